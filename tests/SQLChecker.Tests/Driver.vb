@@ -1,0 +1,55 @@
+Imports System.IO
+Imports System.Reflection
+
+<Assembly: CollectionBehavior(DisableTestParallelization:=True)>
+
+''' <summary>
+''' Drives the form as a user would, without Load: the settings path is set as Load sets it, and
+''' the controls' own events are raised.
+''' </summary>
+Module Driver
+
+    ''' <summary>A new form whose settings file is a fresh one holding these lines.</summary>
+    Function NewForm(ParamArray settings As String()) As QueryAnalytics
+        g_strINIFilePath = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".INI")
+        File.WriteAllLines(g_strINIFilePath, settings)
+        Return New QueryAnalytics
+    End Function
+
+    ''' <summary>Raises a control's event through its protected On... method.</summary>
+    Sub Raise(ByVal control As Object, ByVal method As String, ByVal e As EventArgs)
+        control.GetType().GetMethod(method, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public,
+                                    Nothing, {e.GetType()}, Nothing).Invoke(control, {e})
+    End Sub
+
+    Sub Click(ByVal control As Object)
+        Raise(control, "OnClick", EventArgs.Empty)
+    End Sub
+
+    ''' <summary>
+    ''' Runs the action and answers each message box that it shows with its default button. Returns
+    ''' the texts of the boxes, in order.
+    ''' </summary>
+    Function AnswerBoxes(ByVal action As Action) As List(Of String)
+        Dim Texts As New List(Of String)
+        Dim Answerer As New Timer With {.Interval = 50}
+        AddHandler Answerer.Tick,
+            Sub()
+                For Each Box As Form In Application.OpenForms.Cast(Of Form).ToList()
+                    If Box.GetType().Name.Contains("MessageBox") AndAlso Box.Visible Then
+                        ' Mono's message box keeps its text in this field.
+                        Texts.Add(Box.GetType().GetField("msgbox_text", BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(Box).ToString())
+                        Box.Close()
+                    End If
+                Next
+            End Sub
+        Answerer.Start()
+        Try
+            action()
+        Finally
+            Answerer.Dispose()
+        End Try
+        Return Texts
+    End Function
+
+End Module

@@ -139,15 +139,6 @@ Namespace C1.Win.C1TrueDBGrid
             End Set
         End Property
 
-        Public Property RowHeight As Integer
-            Get
-                Return Grid.RowTemplate.Height
-            End Get
-            Set(ByVal value As Integer)
-                Grid.RowTemplate.Height = value
-            End Set
-        End Property
-
         Public Property RecordSelectorWidth As Integer
             Get
                 Return Grid.RowHeadersWidth
@@ -173,6 +164,8 @@ Namespace C1.Win.C1TrueDBGrid
         Public Property CollapseColor As Color
         Public Property ExpandColor As Color
         Public Property RowSubDividerColor As Color
+        ' Kept only: Mono's grid draws no text in a row this low.
+        Public Property RowHeight As Integer
         Public Property GroupByCaption As String
         Public Property MarqueeStyle As MarqueeEnum
         Public Property PropBag As String

@@ -563,6 +563,58 @@ Partial Public Class QueryAnalytics
         prevgrid = "DG_Indexes"
     End Sub
 
+    Private Sub DG_Grid_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles DG_TableNames.MouseEnter, DG_Variables.MouseEnter
+        ShrinkGrid()
+        sender.Size = New System.Drawing.Size(459, 200)
+        sender.BringToFront()
+        prevgrid = sender.Name
+    End Sub
+
+    ''' <summary>
+    ''' DG_Relations sits at the bottom of the form, so it grows upwards. ShrinkGrid puts it back at
+    ''' Y 469.
+    ''' </summary>
+    Private Sub DG_Relations_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles DG_Relations.MouseEnter
+        ShrinkGrid()
+        DG_Relations.Location = New System.Drawing.Point(DG_Relations.Location.X, 379)
+        DG_Relations.Size = New System.Drawing.Size(459, 200)
+        DG_Relations.BringToFront()
+        prevgrid = "DG_Relations"
+    End Sub
+
+    Private Sub QueryAnalytics_MouseEnter(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.MouseEnter, RichTextBox2.MouseEnter
+        ShrinkGrid()
+    End Sub
+
+#End Region
+
+#Region "Form Event Handlers"
+
+    Private Sub CmdClearErrors_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdClearErrors.Click
+        RichTextBox2.Clear()
+        RichTextBox1.SelectAll()
+        RichTextBox1.SelectionBackColor = RichTextBox1.BackColor
+        RichTextBox1.Select(0, 0)
+    End Sub
+
+    ''' <summary>
+    ''' Load disables Connect; it follows the Server box, typed or picked.
+    ''' </summary>
+    Private Sub CboServer_TextChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles CboServer.TextChanged
+        CmdConnect.Enabled = CboServer.Text <> ""
+    End Sub
+
+    Private Sub HelpToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles HelpToolStripMenuItem.Click
+        MsgBox("How to check your code:" & vbCrLf & vbCrLf & _
+               "1. Enter a server name or pick one from the Server list (Add Server and Drop Server keep the list), then press Connect to Server." & vbCrLf & _
+               "2. Pick the database that the code runs against from the Database list." & vbCrLf & _
+               "3. Paste the code into the upper text box." & vbCrLf & _
+               "4. Tick the checks to run: Relations, Scans, Rules, Permissions, Updates." & vbCrLf & _
+               "5. Press Check Code. The findings are listed by line number in the lower text box, and their lines are highlighted in the code (pink for permissions)." & vbCrLf & _
+               "6. Click on a line of the code to see its number in the Line Number box. Move the mouse onto a grid to enlarge it." & vbCrLf & _
+               "7. Press Clear Errors to clear the messages and the highlighted lines.", MsgBoxStyle.OkOnly, "Help")
+    End Sub
+
 #End Region
 
 End Class

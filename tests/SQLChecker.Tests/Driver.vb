@@ -9,6 +9,9 @@ Imports System.Reflection
 ''' </summary>
 Module Driver
 
+    ' The SQL Server stand-in that tests/run starts, with its sample catalog.
+    Public Const StandIn As String = "localhost,14330"
+
     ''' <summary>A new form whose settings file is a fresh one holding these lines.</summary>
     Function NewForm(ParamArray settings As String()) As QueryAnalytics
         g_strINIFilePath = Path.Combine(Path.GetTempPath(), Guid.NewGuid().ToString("N") & ".INI")

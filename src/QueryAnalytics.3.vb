@@ -272,7 +272,7 @@ Partial Public Class QueryAnalytics
         Try
             ' The upper bound keeps the longest probe, 17 characters, inside the string. The
             ' keywords are matched on upper-cased text.
-            For Z3 = 1 To Z2 - 17
+            For Z3 = 0 To Z2 - 17
                 ' Line feeds are counted from 0, matching the "^n" numbering from CleanCode.
                 If ccode.Substring(Z3, 1) = Char.ConvertFromUtf32(10) Then
                     curline = curline + 1
@@ -348,7 +348,7 @@ Partial Public Class QueryAnalytics
         Z2 = ccode.Length
         Try
             ' The upper bound keeps Substring in range for every probe.
-            For Z3 = 1 To Z2 - 17
+            For Z3 = 0 To Z2 - 17
                 If ccode.Substring(Z3, 1) = Char.ConvertFromUtf32(10) Then
                     curline = curline + 1
                 Else

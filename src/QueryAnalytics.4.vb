@@ -25,9 +25,9 @@ Partial Public Class QueryAnalytics
 
         LineCounter = 0
         Try
-            ' i is a zero-based Substring offset. The upper bound means text of 15 characters or
-            ' fewer is not scanned at all; a 16-character text checks only i = 1.
-            For i As Integer = 1 To CodeLen - 15
+            ' i is a zero-based Substring offset, so the scan starts at the first character. The
+            ' upper bound means text of 15 characters or fewer is not scanned at all.
+            For i As Integer = 0 To CodeLen - 15
 
                 ' Only LF is counted, so CRLF and bare LF each add one line. The count starts at
                 ' 0, so a match on the third line reports 2, the same zero-based numbering

@@ -499,6 +499,12 @@ Endrelation:    Left_Variable_String = ""
                     Dim Cridx As Integer = strParseBuf.IndexOf(vbLf, iOffset)
                     iIndex = strParseBuf.ToUpper.IndexOf("TABLE", iOffset + 7, Cridx - (iOffset + 7))
                 End If
+                ' A DECLARE without TABLE before the next CREATE TABLE is stepped over, so that a
+                ' DECLARE ... TABLE between the two is still read.
+                If iIndex = -1 And iOffset <> -1 And (iOffset < iRet_Code Or iRet_Code = -1) Then
+                    indexm = iOffset
+                    Continue For
+                End If
                 ' The earlier of the two forms is parsed first.
                 If iIndex < iRet_Code And iIndex <> -1 Then
                     iRet_Code = iIndex

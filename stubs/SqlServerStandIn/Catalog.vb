@@ -35,6 +35,7 @@ End Class
 ''' <summary>A table that a SELECT reads, as its FROM list or a JOIN names it.</summary>
 Public Class TableReference
     Public Name As String
+    Public Database As String
     Public AliasName As String
     Public Table As Table
     Public Seekable As Index
@@ -79,17 +80,22 @@ Public Class Catalog
         Return If(i < tokens.Count, tokens(i).Upper(), "")
     End Function
 
-    ''' <summary>Reads a dotted name at i and returns its last part; i is left after it.</summary>
-    Private Shared Function ReadName(ByVal tokens As List(Of Token), ByRef i As Integer) As String
-        Dim Name As String = ""
+    ''' <summary>Reads a dotted name at i and returns its parts; i is left after it.</summary>
+    Private Shared Function ReadParts(ByVal tokens As List(Of Token), ByRef i As Integer) As List(Of String)
+        Dim Parts As New List(Of String) From {""}
         Do
             If i < tokens.Count AndAlso tokens(i).Kind = "w"c Then
-                Name = tokens(i).Text
+                Parts(Parts.Count - 1) = tokens(i).Text
                 i += 1
             End If
-            If Upper(tokens, i) <> "." Then Return Name
+            If Upper(tokens, i) <> "." Then Return Parts
+            Parts.Add("")
             i += 1
         Loop
+    End Function
+
+    Private Shared Function ReadName(ByVal tokens As List(Of Token), ByRef i As Integer) As String
+        Return ReadParts(tokens, i).Last()
     End Function
 
     ''' <summary>Skips the parenthesis at i and what it holds; i is left after the closing one.</summary>
@@ -213,8 +219,9 @@ Public Class Catalog
         Dim References = ReadTables(statement)
         For Each Reference In References
             If Reference.Name.StartsWith("@") Then Continue For
-            If Not Databases(database).TryGetValue(Reference.Name, Reference.Table) Then
-                Throw New ArgumentException("Invalid object name '" & Reference.Name & "'.")
+            If Reference.Database = "" Then Reference.Database = database
+            If Not Databases.ContainsKey(Reference.Database) OrElse Not Databases(Reference.Database).TryGetValue(Reference.Name, Reference.Table) Then
+                Throw New ServerError(208, "Invalid object name '" & Reference.Name & "'.")
             End If
         Next
         FindSeeks(statement, References)
@@ -225,7 +232,7 @@ Public Class Catalog
         Dim Node As Integer = 2
         For Each Reference In References
             Dim Operation As String, Argument As String
-            Dim TableObject As String = "[" & database & "].[dbo].[" & Reference.Name & "]"
+            Dim TableObject As String = "[" & Reference.Database & "].[dbo].[" & Reference.Name & "]"
             Dim Clustered = If(Reference.Table Is Nothing, Nothing, Reference.Table.Indexes.Find(Function(x) x.Clustered))
             If Reference.Table Is Nothing Then
                 Operation = "Table Scan" : Argument = "OBJECT:(" & Reference.Name & ")"
@@ -257,7 +264,8 @@ Public Class Catalog
                     If Upper(tokens, k) = "AS" Then k += 1
                     If k < tokens.Count AndAlso tokens(k).Kind = "w"c AndAlso Not Keywords.Contains(Upper(tokens, k)) Then k += 1
                 ElseIf k < tokens.Count AndAlso tokens(k).Kind = "w"c AndAlso Not Keywords.Contains(Upper(tokens, k)) Then
-                    Dim Reference As New TableReference With {.Name = ReadName(tokens, k)}
+                    Dim Parts = ReadParts(tokens, k)
+                    Dim Reference As New TableReference With {.Name = Parts.Last(), .Database = If(Parts.Count > 2, Parts(Parts.Count - 3), "")}
                     If Upper(tokens, k) = "AS" Then k += 1
                     If k < tokens.Count AndAlso tokens(k).Kind = "w"c AndAlso Not Keywords.Contains(Upper(tokens, k)) Then
                         Reference.AliasName = tokens(k).Text

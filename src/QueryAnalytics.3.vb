@@ -210,12 +210,15 @@ Partial Public Class QueryAnalytics
                 CmtEnd = Cleantext.IndexOf("*/", Z2 + 2) + 2
                 Dim Z5 As Integer = CmtEnd
                 LNE = Cleantext.IndexOf(System.[Char].ConvertFromUtf32(10), Z2)
+                ' A comment on the last line, with no line feed after it, ends with the text.
+                If LNE = -1 Then LNE = Cleantext.Length
                 If LNE > CmtEnd - 2 Then LNE = CmtEnd - 2 'look for end of line characters.
                 Z2 = Z2 + 2
                 While Z2 < CmtEnd
                     Cleantext = Cleantext.Remove(Z2, LNE - Z2)
                     Z2 = Z2 + 2
                     LNE = Cleantext.IndexOf(System.[Char].ConvertFromUtf32(10), Z2)
+                    If LNE = -1 Then LNE = Cleantext.Length
                     Z = LNE
                     If LNE > CmtEnd Then Exit While
                     CmtEnd = Cleantext.IndexOf("*/", Z3)
@@ -225,6 +228,7 @@ Partial Public Class QueryAnalytics
                 End While
                 If CmtEnd = -1 Then Exit While
                 Z = Cleantext.IndexOf(System.[Char].ConvertFromUtf32(10), Z)
+                If Z = -1 Then Exit While
             End While
             'remove -- remarks from the cleantext variable
             Z = 0

@@ -29,6 +29,50 @@ Module Driver
         Raise(control, "OnClick", EventArgs.Empty)
     End Sub
 
+    ''' <summary>A form connected to the stand-in, the Sales database picked and this code pasted.</summary>
+    Function ConnectedForm(ByVal code As String) As QueryAnalytics
+        Dim Form = NewForm("[SERVERS]")
+        Form.CboServer.Text = StandIn
+        Assert.Empty(AnswerBoxes(Sub() Click(Form.CmdConnect)))
+        Form.CboDatabase.Text = "Sales"
+        Form.RichTextBox1.Text = code
+        Return Form
+    End Function
+
+    ''' <summary>Ticks only these checks and presses Check Code; returns the message boxes shown.</summary>
+    Function CheckCode(ByVal form As QueryAnalytics, ParamArray checks As CheckBox()) As List(Of String)
+        For Each Box In {form.ChkboxRelations, form.ChkBoxScans, form.ChkboxRules, form.ChkBoxPermissions, form.ChkBoxUpdates}
+            Box.Checked = checks.Contains(Box)
+        Next
+        Return AnswerBoxes(Sub() Click(form.CmdQAAll))
+    End Function
+
+    ''' <summary>The findings, with line ends as line feeds.</summary>
+    Function Findings(ByVal form As QueryAnalytics) As String
+        Return form.RichTextBox2.Text.Replace(vbCr, "")
+    End Function
+
+    ''' <summary>A grid's rows, each as its values joined by " | ".</summary>
+    Function Rows(ByVal grid As C1.Win.C1TrueDBGrid.C1TrueDBGrid) As String()
+        Return TableRows(CType(grid.DataSource, DataTable))
+    End Function
+
+    Function TableRows(ByVal table As DataTable) As String()
+        Return table.Rows.Cast(Of DataRow).Select(Function(r) String.Join(" | ", r.ItemArray)).ToArray()
+    End Function
+
+    Function CallPrivate(ByVal form As QueryAnalytics, ByVal name As String, ParamArray args As Object()) As Object
+        Return GetType(QueryAnalytics).GetMethod(name, BindingFlags.Instance Or BindingFlags.NonPublic Or BindingFlags.Public).Invoke(form, args)
+    End Function
+
+    Function PrivateField(ByVal form As QueryAnalytics, ByVal name As String) As Object
+        Return GetType(QueryAnalytics).GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic).GetValue(form)
+    End Function
+
+    Sub SetPrivateField(ByVal form As QueryAnalytics, ByVal name As String, ByVal value As Object)
+        GetType(QueryAnalytics).GetField(name, BindingFlags.Instance Or BindingFlags.NonPublic).SetValue(form, value)
+    End Sub
+
     ''' <summary>
     ''' Runs the action and answers each message box that it shows with its default button. Returns
     ''' the texts of the boxes, in order.

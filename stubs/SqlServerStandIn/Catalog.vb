@@ -188,7 +188,12 @@ Public Class Catalog
             ItemStart = k + 1
             If Item.Count = 0 Then Continue For
             Dim First As String = Item(0).Upper()
-            If First = "CONSTRAINT" Then Item.RemoveRange(0, 2) : First = Item(0).Upper()
+            Dim ConstraintName As String = Nothing
+            If First = "CONSTRAINT" Then
+                ConstraintName = Item(1).Text
+                Item.RemoveRange(0, 2)
+                First = Item(0).Upper()
+            End If
             Dim Words = Item.Select(Function(t) t.Upper()).ToList()
             Dim KeyAt As Integer = Math.Max(Words.IndexOf("PRIMARY"), Words.IndexOf("UNIQUE"))
             If First <> "PRIMARY" AndAlso First <> "UNIQUE" AndAlso First <> "FOREIGN" AndAlso First <> "CHECK" Then
@@ -196,7 +201,7 @@ Public Class Catalog
             End If
             If KeyAt = -1 Then Continue For
             Dim KeyIndex As New Index With {
-                .Name = If(Words(KeyAt) = "PRIMARY", "PK_", "UQ_") & table.Name,
+                .Name = If(ConstraintName, If(Words(KeyAt) = "PRIMARY", "PK_", "UQ_") & table.Name),
                 .Clustered = Words(KeyAt) = "PRIMARY" AndAlso Not Words.Contains("NONCLUSTERED") AndAlso Not table.Indexes.Exists(Function(x) x.Clustered)}
             Dim ListAt As Integer = Words.IndexOf("(", KeyAt)
             If First = "PRIMARY" OrElse First = "UNIQUE" Then

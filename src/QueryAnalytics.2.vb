@@ -255,6 +255,9 @@ Partial Public Class QueryAnalytics
         ProgressBar1.Value = 0
 
         RichTextBox2.Clear()
+        ' HiLightLineNumber's cached position belongs to the text of the run before.
+        PrevLine = 0
+        PrevIndex = 0
         ' ReDim without Preserve discards everything from the previous run. These bounds are the
         ' capacities for a single run.
         ReDim Table_Names_Array(250, 2)

@@ -127,4 +127,15 @@ Public Class CheckCodeTests
         Assert.Equal(Color.Yellow, Form.RichTextBox1.SelectionBackColor)
     End Sub
 
+    <Fact>
+    Public Sub ASecondRunOnOtherCodeHighlightsItsOwnLine()
+        Dim Form = ConnectedForm(Code("a", "b", "GRANT SELECT ON Orders TO u", "c"))
+        Assert.Empty(CheckCode(Form, Form.ChkBoxPermissions))
+        Form.RichTextBox1.Text = Code("SELECT Name FROM Customers WHERE City = 'York' AND Region = 'YK'", "SELECT 1", "SELECT 2",
+                                      "SELECT 3", "SELECT 4", "DENY SELECT ON Orders TO u", "c")
+        Assert.Empty(CheckCode(Form, Form.ChkBoxPermissions))
+        Assert.StartsWith("Line:5    Found ""DENY """, Findings(Form))
+        Assert.Contains("DENY SELECT ON Orders TO u", Form.RichTextBox1.SelectedText)
+    End Sub
+
 End Class

@@ -20,10 +20,6 @@ Public Class Table
     Public ReadOnly Columns As New List(Of String())
     Public ReadOnly Indexes As New List(Of Index)
     Public Rows As Integer
-
-    Public Function HasColumn(ByVal column As String) As Boolean
-        Return Columns.Exists(Function(c) String.Equals(c(0), column, StringComparison.OrdinalIgnoreCase))
-    End Function
 End Class
 
 Public Class Index
@@ -256,6 +252,11 @@ Public Class Catalog
         Return Rows
     End Function
 
+    ''' <summary>Whether the token at i is a name that is not a keyword, as a table or alias is.</summary>
+    Private Shared Function IsName(ByVal tokens As List(Of Token), ByVal i As Integer) As Boolean
+        Return i < tokens.Count AndAlso tokens(i).Kind = "w"c AndAlso Not Keywords.Contains(Upper(tokens, i))
+    End Function
+
     ''' <summary>The tables of each FROM list and JOIN in the statement, subqueries included.</summary>
     Private Shared Function ReadTables(ByVal tokens As List(Of Token)) As List(Of TableReference)
         Dim References As New List(Of TableReference)
@@ -267,12 +268,12 @@ Public Class Catalog
                 If Upper(tokens, k) = "(" Then
                     k = SkipParentheses(tokens, k)
                     If Upper(tokens, k) = "AS" Then k += 1
-                    If k < tokens.Count AndAlso tokens(k).Kind = "w"c AndAlso Not Keywords.Contains(Upper(tokens, k)) Then k += 1
-                ElseIf k < tokens.Count AndAlso tokens(k).Kind = "w"c AndAlso Not Keywords.Contains(Upper(tokens, k)) Then
+                    If IsName(tokens, k) Then k += 1
+                ElseIf IsName(tokens, k) Then
                     Dim Parts = ReadParts(tokens, k)
                     Dim Reference As New TableReference With {.Name = Parts.Last(), .Database = If(Parts.Count > 2, Parts(Parts.Count - 3), "")}
                     If Upper(tokens, k) = "AS" Then k += 1
-                    If k < tokens.Count AndAlso tokens(k).Kind = "w"c AndAlso Not Keywords.Contains(Upper(tokens, k)) Then
+                    If IsName(tokens, k) Then
                         Reference.AliasName = tokens(k).Text
                         k += 1
                     End If

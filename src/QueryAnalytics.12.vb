@@ -421,6 +421,8 @@ Partial Public Class QueryAnalytics
                 next_block_end = Textin.IndexOf("*/", next_comment + 2) + 2
                 Dim saveblockend As Integer = next_block_end
                 next_line_start = Textin.IndexOf(Chr(10), next_comment)
+                ' A comment on the last line, with no line feed after it, ends with the text.
+                If next_line_start = -1 Then next_line_start = Textin.Length
                 If next_line_start > next_block_end - 2 And Not next_block_end = 1 Then _
                         next_line_start = next_block_end - 2
 
@@ -432,6 +434,7 @@ Partial Public Class QueryAnalytics
                     Textin = Textin.Remove(next_comment, next_line_start - next_comment)
                     next_comment = next_comment + 1
                     next_line_start = Textin.IndexOf(Chr(10), next_comment)
+                    If next_line_start = -1 Then next_line_start = Textin.Length
                     current_location = next_line_start
                     If next_line_start > next_block_end Then Exit While
                     next_block_end = Textin.IndexOf("*/", next_block_start)
@@ -444,6 +447,7 @@ Partial Public Class QueryAnalytics
                 ' left as is.
                 If next_block_end = 1 Then Exit While
                 current_location = Textin.IndexOf(Chr(10), current_location)
+                If current_location = -1 Then Exit While
             End While
 
             ' find single line comments

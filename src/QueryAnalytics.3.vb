@@ -208,6 +208,8 @@ Partial Public Class QueryAnalytics
                 Z2 = Cleantext.IndexOf("/*", Z)
                 If Z2 = -1 Then Exit While Else Z3 = Z2
                 CmtEnd = Cleantext.IndexOf("*/", Z2 + 2) + 2
+                ' An unterminated block comment ends the block pass, as in ClearComments.
+                If CmtEnd = 1 Then Exit While
                 Dim Z5 As Integer = CmtEnd
                 LNE = Cleantext.IndexOf(System.[Char].ConvertFromUtf32(10), Z2)
                 ' A comment on the last line, with no line feed after it, ends with the text.

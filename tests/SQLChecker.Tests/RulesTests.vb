@@ -21,8 +21,13 @@ Public Class RulesTests
         CallPrivate(Form, "CleanCode")
         Assert.Equal("SELECT a FROM t /**/^0", PrivateField(Form, "Cleantext"))
 
+        Form.RichTextBox1.Text = "SELECT 1" & vbLf & "SELECT 2 /* open"
+        CallPrivate(Form, "CleanCode")
+        Assert.Equal("SELECT 1^0" & vbLf & "SELECT 2 /* open^1", PrivateField(Form, "Cleantext"))
+
         Assert.Equal("SELECT a /*" & vbLf & "y */ FROM t --" & vbLf & "WHERE b = 1",
                      Form.ClearComments("SELECT a /* x" & vbLf & "y */ FROM t -- note" & vbLf & "WHERE b = 1"))
+        Assert.Equal("SELECT a --" & vbLf & "FROM t /**/", Form.ClearComments("SELECT a -- note" & vbLf & "FROM t /* x */"))
     End Sub
 
     <Fact>

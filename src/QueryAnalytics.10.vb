@@ -451,7 +451,10 @@ Partial Public Class QueryAnalytics
         Try
             'Scan text for "Alter Procedure" tags and separate code into batches.
             TCnt = 0
-            ScanText = RichTextBox1.Text
+            ' The closing line feed ends a last line that holds ALTER or CREATE for the header
+            ' search below, and lets the line search read the character after a name, a SELECT
+            ' or a line comment that ends the text.
+            ScanText = RichTextBox1.Text & vbLf
             End_Of_Space = ScanText.Length
             ' Colcnt is reset once per scan, not per batch, so table rows from all batches collect
             ' in one array.

@@ -28,13 +28,12 @@ Partial Public Class QueryAnalytics
             Dim ProcHeader As String
             Dim AlterPosition As Integer = SendText.ToUpper.IndexOf("ALTER")
             If AlterPosition <> -1 Then
-                ' Substring throws if fewer than 80 characters follow, and the outer empty Catch
-                ' then ends the whole scan.
-                ProcHeader = SendText.Substring(AlterPosition, 80)
+                ' At most 80 characters, as many as follow.
+                ProcHeader = SendText.Substring(AlterPosition, Math.Min(80, SendText.Length - AlterPosition))
             Else
                 Dim CreatePosition As Integer = SendText.ToUpper.IndexOf("CREATE")
                 If CreatePosition <> -1 Then
-                    ProcHeader = SendText.Substring(CreatePosition, 80)
+                    ProcHeader = SendText.Substring(CreatePosition, Math.Min(80, SendText.Length - CreatePosition))
                 End If
             End If
 
@@ -120,6 +119,7 @@ Partial Public Class QueryAnalytics
                             Dim AlterPos As Integer = DeclareString.ToUpper.IndexOf("ALTER", i)
                             If AlterPos = -1 Then Exit For
                             ProcedurePos = DeclareString.ToUpper.IndexOf(vbLf, AlterPos)
+                            If ProcedurePos = -1 Then ProcedurePos = DeclareString.Length
                             Dim CatPos As Integer = DeclareString.ToUpper.IndexOf("@", AlterPos)
                             Dim SqlPos As Integer = DeclareString.ToUpper.IndexOf("PROCEDURE", AlterPos, ProcedurePos - AlterPos)
                             If SqlPos <> -1 Then
@@ -137,6 +137,7 @@ Partial Public Class QueryAnalytics
                             Dim CreatePos As Integer = DeclareString.ToUpper.IndexOf("CREATE", i)
                             If CreatePos = -1 Then Exit For
                             ProcedurePos = DeclareString.ToUpper.IndexOf(vbLf, CreatePos)
+                            If ProcedurePos = -1 Then ProcedurePos = DeclareString.Length
                             Dim CatPos As Integer = DeclareString.ToUpper.IndexOf("@", CreatePos)
                             Dim SqlPos As Integer = DeclareString.ToUpper.IndexOf("PROCEDURE", CreatePos, ProcedurePos - CreatePos)
                             If SqlPos <> -1 Then
@@ -154,6 +155,7 @@ Partial Public Class QueryAnalytics
                             Dim AlterPos As Integer = DeclareString.ToUpper.IndexOf("ALTER", i)
                             If AlterPos = -1 Then Exit For
                             ProcedurePos = DeclareString.ToUpper.IndexOf(vbLf, AlterPos)
+                            If ProcedurePos = -1 Then ProcedurePos = DeclareString.Length
                             Dim CatPos As Integer = DeclareString.ToUpper.IndexOf("@", AlterPos)
                             Dim SqlPos As Integer = DeclareString.ToUpper.IndexOf("PROCEDURE", AlterPos, ProcedurePos - AlterPos)
                             If SqlPos <> -1 Then
@@ -169,6 +171,7 @@ Partial Public Class QueryAnalytics
                             Dim CreatePos As Integer = DeclareString.ToUpper.IndexOf("CREATE", i)
                             If CreatePos = -1 Then Exit For
                             ProcedurePos = DeclareString.ToUpper.IndexOf(vbLf, CreatePos)
+                            If ProcedurePos = -1 Then ProcedurePos = DeclareString.Length
                             Dim CatPos As Integer = DeclareString.ToUpper.IndexOf("@", CreatePos)
                             Dim SqlPos As Integer = DeclareString.ToUpper.IndexOf("PROCEDURE", CreatePos, ProcedurePos - CreatePos)
                             If SqlPos <> -1 Then
@@ -223,17 +226,18 @@ Partial Public Class QueryAnalytics
             DeclareString = DeclareString + "       "
             ' From the header's AS onward, appends each DECLARE statement up to the next statement
             ' keyword, so body variables are declared with the parameters. Setting i to z resumes
-            ' the search after the appended text.
+            ' the search after the appended text. A DECLARE with no keyword after it declares
+            ' nothing that a later SELECT uses, and is left out.
             For i = SavePosition To SendText.Length
                 Dim DeclarePos As Integer = SendText.ToUpper().IndexOf("DECLARE", i)
                 If DeclarePos = -1 Then Exit For
                 Dim AfterDECLARE As String = SendText.Substring(DeclarePos + 7, 1)
                 Dim Pos As Integer = InStr("ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz12345678,-_@.", AfterDECLARE, CompareMethod.Binary)
                 If Pos = 0 Then 'Text is Not a character.  Is it a Table Variable Data Type?
-                    For z = DeclarePos To SendText.Length
+                    For z = DeclarePos To SendText.Length - 7
                         If SendText.Substring(z, 6).ToUpper = "SELECT" Or SendText.Substring(z, 7).ToUpper = "INSERT" & " " Or SendText.Substring(z, 7).ToUpper = "INSERT" & vbTab Or SendText.Substring(z, 7).ToUpper = "UPDATE" & " " Or SendText.Substring(z, 7).ToUpper = "UPDATE" & vbTab Or _
                         SendText.Substring(z, 7).ToUpper = "DELETE" & " " Or SendText.Substring(z, 7).ToUpper = "DELETE" & vbTab Or SendText.Substring(z, 3).ToUpper = "IF " Or SendText.Substring(z, 3).ToUpper = "IF" & vbTab Or SendText.Substring(z, 6).ToUpper = "BEGIN " Or _
-                        SendText.Substring(z, 6).ToUpper = "BEGIN" & vbTab Or SendText.Substring(z, 6).ToUpper = "BEGIN" & vbLf Or SendText.Substring(z, 5).ToUpper = "ALTER" Or SendText.Substring(z, 4).ToUpper = "EXEC" Or SendText.Substring(z, 6).ToUpper = "CREATE" Or SendText.Substring(z, 6).ToUpper = "--999" Or _
+                        SendText.Substring(z, 6).ToUpper = "BEGIN" & vbTab Or SendText.Substring(z, 6).ToUpper = "BEGIN" & vbLf Or SendText.Substring(z, 5).ToUpper = "ALTER" Or SendText.Substring(z, 4).ToUpper = "EXEC" Or SendText.Substring(z, 6).ToUpper = "CREATE" Or SendText.Substring(z, 5).ToUpper = "--999" Or _
                         SendText.Substring(z, 4).ToUpper = "SET" & vbTab Or SendText.Substring(z, 4).ToUpper = "SET" & " " Then
                             DeclareString = DeclareString + SendText.Substring(DeclarePos, z - DeclarePos)
                             i = z

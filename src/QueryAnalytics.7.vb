@@ -221,6 +221,8 @@ Partial Public Class QueryAnalytics
 
             Catch ex As Exception
                 MsgBox("Error retrieving the line number in Procedure: GetLineNumber_by_search_pattern, Error: " + ex.Message, , "ERROR")
+                ' Nothing has changed, so a retry would fail the same way.
+                Exit Do
             End Try
         Loop
     End Function

@@ -73,6 +73,21 @@ Public Class CheckCodeTests
     End Sub
 
     <Fact>
+    Public Sub CheckScansReadsProcedureHeadersAndTheEndOfTheText()
+        Dim Form = ConnectedForm("")
+        For Each Batch In {
+            (Lines:={"ALTER PROCEDURE dbo.ProductsAbove @Price money AS", "SELECT Description FROM Products WHERE Price > @Price"}, Finding:="Line:1   Table Scan found on: Products"),
+            (Lines:={"CREATE PROCEDURE dbo.Cheap AS", "SELECT Description FROM Products WHERE Price > 1"}, Finding:="Line:1   Table Scan found on: Products"),
+            (Lines:={"SELECT Description FROM Products WHERE Price > 1", "ALTER TABLE Products ADD Note varchar(10), Note2 varchar(10), Note3 varchar(10)"}, Finding:="Line:0   Table Scan found on: Products"),
+            (Lines:={"SELECT Description FROM Products WHERE Price > 1", "DECLARE @Unused int"}, Finding:="Line:0   Table Scan found on: Products"),
+            (Lines:={"SELECT 1", "SELECT Name FROM Customers"}, Finding:="Line:1   Clustered Index Scan found on: Customers")}
+            Form.RichTextBox1.Text = Code(Batch.Lines)
+            Assert.Empty(CheckCode(Form, Form.ChkBoxScans))
+            Assert.StartsWith(Batch.Finding, Findings(Form))
+        Next
+    End Sub
+
+    <Fact>
     Public Sub CheckRulesReportsEachRuleOnItsLine()
         Dim Form = ConnectedForm(Code(
             "SELECT * FROM Orders WHERE Status NOT IN ('OPEN')",

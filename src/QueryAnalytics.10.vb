@@ -214,9 +214,12 @@ Partial Public Class QueryAnalytics
                                     Mid(NewString.ToUpper, TCnt2, 7) = "DECIMAL" Or _
                                     Mid(NewString.ToUpper, TCnt2, 3) = "DEC" Or _
                                     Mid(NewString.ToUpper, TCnt2, 7) = "NUMERIC" Or _
+                                    Mid(NewString.ToUpper, TCnt2, 5) = "FLOAT" Or _
+                                    Mid(NewString.ToUpper, TCnt2, 4) = "REAL" Or _
                                     Mid(NewString.ToUpper, TCnt2, 5) = "MONEY" Or _
                                     Mid(NewString.ToUpper, TCnt2, 10) = "SMALLMONEY" Or _
                                     Mid(NewString.ToUpper, TCnt2, 8) = "DATETIME" Or _
+                                    Mid(NewString.ToUpper, TCnt2, 4) = "DATE" Or _
                                     Mid(NewString.ToUpper, TCnt2, 13) = "SMALLDATETIME" Or _
                                     Mid(NewString.ToUpper, TCnt2, 4) = "CHAR" Or _
                                     Mid(NewString.ToUpper, TCnt2, 7) = "VARCHAR" Or _

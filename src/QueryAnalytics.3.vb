@@ -150,8 +150,11 @@ Partial Public Class QueryAnalytics
                     If LineEnd = -1 Then LineEnd = Z2
                     Z6 = StmtStart
                     LnCnt2 = 0
+                    ' Counts the line feeds from the statement start to LineEnd; the count ends
+                    ' at the last line feed of the text.
                     While Z6 < LineEnd
                         Z6 = textin.IndexOf(System.[Char].ConvertFromUtf32(10), Z6) + 1
+                        If Z6 = 0 Then Exit While
                         LnCnt2 = LnCnt2 + 1
                     End While
                     LineStart = StmtStart
@@ -160,9 +163,9 @@ Partial Public Class QueryAnalytics
                     ' line up. Without a marker, IndexOf returns -1, Remove throws, and the error
                     ' box is shown.
                     asciicode = textin.IndexOf("^", LineStart)
-                    ' This runs LnCnt2 + 1 times: once for each line counted from the statement
-                    ' start to LineEnd, plus the line after.
-                    For Z6 = 0 To LnCnt2
+                    ' This runs LnCnt2 times: once for each line counted from the statement start
+                    ' to LineEnd.
+                    For Z6 = 1 To LnCnt2
                         textin = textin.Remove(LineStart, asciicode - LineStart)
                         LineStart = textin.IndexOf(System.[Char].ConvertFromUtf32(10), LineStart) + 1
                         asciicode = textin.IndexOf("^", LineStart)

@@ -541,7 +541,7 @@ exit_find_function:
                 vartype = "NUMERIC"
             ElseIf vartype = "BIT" Then
                 vartype = "BIT"
-            ElseIf vartype = "DATETIME" Or vartype = "SMALLDATETIME" Then
+            ElseIf vartype = "DATETIME" Or vartype = "SMALLDATETIME" Or vartype = "DATE" Then
                 vartype = "DATETIME"
             ElseIf vartype = "CHAR" Or vartype = "VARCHAR" Or vartype = "TEXT" Then
                 vartype = "CHARACTER"

@@ -494,9 +494,10 @@ Endrelation:    Left_Variable_String = ""
                 If iRet_Code = -1 And iOffset = -1 Then Exit Sub
                 Dim iIndex As Integer = -1
                 If iOffset <> -1 Then
-                    ' DECLARE counts only with TABLE after it on the same line. With no line feed
-                    ' after DECLARE the negative count throws and ends the method.
+                    ' DECLARE counts only with TABLE after it on the same line. The last line
+                    ' runs to the end of the text.
                     Dim Cridx As Integer = strParseBuf.IndexOf(vbLf, iOffset)
+                    If Cridx = -1 Then Cridx = strParseBuf.Length
                     iIndex = strParseBuf.ToUpper.IndexOf("TABLE", iOffset + 7, Cridx - (iOffset + 7))
                 End If
                 ' A DECLARE without TABLE before the next CREATE TABLE is stepped over, so that a
@@ -525,10 +526,10 @@ Endrelation:    Left_Variable_String = ""
                     End If
                     For Column_Index = iRet_Code To strParseBuf.Length
                         current_column = strParseBuf.Substring(Column_Index, 1)
-                        ' InStr is 1-based and returns 0 when absent. Only the listed characters
-                        ' build the name, and the set holds the digits 1 to 8. Leading blanks are
-                        ' skipped, and a line feed before any name character means no table.
-                        iIndex = InStr("ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz12345678@[]-._#", current_column)
+                        ' InStr is 1-based and returns 0 when absent. Only the listed characters,
+                        ' digits among them, build the name. Leading blanks are skipped, and a
+                        ' line feed before any name character means no table.
+                        iIndex = InStr("ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789@[]-._#", current_column)
                         If iIndex <> 0 Then
                             bolTableFound = True
                             Half_Baked_tmpCreateTable = Half_Baked_tmpCreateTable & current_column
@@ -572,7 +573,7 @@ Endrelation:    Left_Variable_String = ""
                                 End If
                                 ' Brackets, "@", "." and "#" are not in this set, so "[ID]" is
                                 ' stored as "ID".
-                                iIndex = InStr("ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz12345678-_", current_column)
+                                iIndex = InStr("ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789-_", current_column)
                                 If current_column = "(" Then
                                     count_parens = count_parens + 1 ' increment the parentheses count
                                     ' A "(" after a type ends that type, so "VARCHAR(50)" is
@@ -690,14 +691,14 @@ Endrelation:    Left_Variable_String = ""
             For index1 As Integer = 0 To lParseBufLen
                 Dim Operator_Index_Updated As Integer
                 ' A SELECT counts only when followed by a space, line feed, tab or "^". The
-                ' earliest of the four found is used.
+                ' earliest of the four found is used, -1 meaning not found.
                 Dim Select_Index As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT ", CInt(index1))
                 Dim Select_Return_Index As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT" & Chr(10), CInt(index1))
                 Dim SELECT_TAB_INDEX As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT" & Chr(9), CInt(index1))
                 Dim SELECT_COLON_INDEX As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT" & Chr(94), CInt(index1))
-                If Select_Return_Index <> -1 And Select_Return_Index < Select_Index Then Select_Index = Select_Return_Index
-                If SELECT_TAB_INDEX <> -1 And SELECT_TAB_INDEX < Select_Index Then Select_Index = SELECT_TAB_INDEX
-                If SELECT_COLON_INDEX <> -1 And SELECT_COLON_INDEX < Select_Index Then Select_Index = SELECT_COLON_INDEX
+                If Select_Return_Index <> -1 And (Select_Return_Index < Select_Index Or Select_Index = -1) Then Select_Index = Select_Return_Index
+                If SELECT_TAB_INDEX <> -1 And (SELECT_TAB_INDEX < Select_Index Or Select_Index = -1) Then Select_Index = SELECT_TAB_INDEX
+                If SELECT_COLON_INDEX <> -1 And (SELECT_COLON_INDEX < Select_Index Or Select_Index = -1) Then Select_Index = SELECT_COLON_INDEX
                 If Select_Index = -1 Then
                     Exit Sub
                 Else

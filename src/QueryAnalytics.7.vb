@@ -298,9 +298,13 @@ Partial Public Class QueryAnalytics
             PrimaryString = MarkedTextBox.Substring(StartSearch, EndSearch - StartSearch)
             ''Find the FROM
             SelectFrom = PrimaryString.ToUpper.IndexOf("FROM ")
+            ' A FROM that ends a longer name, as in DateFrom, is not the keyword.
+            While SelectFrom > 0 AndAlso InStr("ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789_@#", PrimaryString.Substring(SelectFrom - 1, 1)) <> 0
+                SelectFrom = PrimaryString.ToUpper.IndexOf("FROM ", SelectFrom + 1)
+            End While
             ' When "FROM " is missing, SelectFrom is -1, so SelectFrom + 1 starts the later
-            ' searches at 0.
-            If SelectFrom = -1 Then SelectFrom = PrimaryString.ToUpper.IndexOf("FROM" + vbLf, SelectFrom + 1)
+            ' searches at 0. A FROM at the end of a line is followed by its "^n" marker.
+            If SelectFrom = -1 Then SelectFrom = PrimaryString.ToUpper.IndexOf("FROM^", SelectFrom + 1)
             If SelectFrom = -1 Then SelectFrom = PrimaryString.ToUpper.IndexOf("FROM" + ControlChars.Tab, SelectFrom + 1)
 
             ' A second SELECT before the first FROM means that FROM belongs to the inner query, so
@@ -309,7 +313,7 @@ Partial Public Class QueryAnalytics
             'check for false positives, where there is no COMMA in the Select statement...
             If TC > 0 And TC < SelectFrom And PrimaryString.ToUpper.Substring(TC + 6, 1) <> "E" And PrimaryString.ToUpper.Substring(TC + 6, 1) <> "I" Then
                 SelectFrom = PrimaryString.ToUpper.IndexOf("FROM ", SelectFrom + 1)
-                If SelectFrom = -1 Then SelectFrom = PrimaryString.ToUpper.IndexOf("FROM" + vbLf, SelectFrom + 1)
+                If SelectFrom = -1 Then SelectFrom = PrimaryString.ToUpper.IndexOf("FROM^", SelectFrom + 1)
                 If SelectFrom = -1 Then SelectFrom = PrimaryString.ToUpper.IndexOf("FROM" + ControlChars.Tab, SelectFrom + 1)
             End If
 

@@ -24,7 +24,7 @@ Partial Public Class QueryAnalytics
             quoteCheck = False
 
             newlinepos = FromText.ToUpper.IndexOf("FROM ")
-            If newlinepos = -1 Then newlinepos = FromText.ToUpper.IndexOf("FROM" + vbLf)
+            If newlinepos = -1 Then newlinepos = FromText.ToUpper.IndexOf("FROM^")
             If newlinepos = -1 Then newlinepos = FromText.ToUpper.IndexOf("FROM" + vbTab)
 
             ' Length excludes the padding. Both loops stop at Length, which is the first padding
@@ -41,7 +41,7 @@ Partial Public Class QueryAnalytics
             FromTextPlus = FromText + "        " + vbLf
 
             FromCount = FromTextPlus.ToUpper.IndexOf("FROM ")
-            If FromCount = -1 Then FromCount = FromTextPlus.ToUpper.IndexOf("FROM" + vbLf)
+            If FromCount = -1 Then FromCount = FromTextPlus.ToUpper.IndexOf("FROM^")
             If FromCount = -1 Then FromCount = FromTextPlus.ToUpper.IndexOf("FROM" + vbTab)
             ' Without a FROM, nothing is added to dt.
             If FromCount < 0 Then Exit Sub
@@ -54,8 +54,10 @@ Partial Public Class QueryAnalytics
 
                 newlinepos = runpointer
 
-                ' The scan starts only at FROM followed by a space, a tab or "^".
-                If FromTextPlus.ToUpper.Substring(newlinepos, 5) = "FROM " = True Or FromTextPlus.ToUpper.Substring(newlinepos, 5) = "FROM" + vbTab = True Or FromTextPlus.ToUpper.Substring(newlinepos, 5) = "FROM" + "^" = True Then
+                ' The scan starts only at FROM followed by a space, a tab or "^", and not at one
+                ' that ends a longer name, as in DateFrom.
+                If (FromTextPlus.ToUpper.Substring(newlinepos, 5) = "FROM " = True Or FromTextPlus.ToUpper.Substring(newlinepos, 5) = "FROM" + vbTab = True Or FromTextPlus.ToUpper.Substring(newlinepos, 5) = "FROM" + "^" = True) AndAlso
+                        (newlinepos = 0 OrElse InStr("ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz0123456789_@#", FromTextPlus.Substring(newlinepos - 1, 1)) = 0) Then
                     'start of process
 
                     SELECT_START_POINT = FromTextPlus.ToUpper.IndexOf("FROM", runpointer) + 4

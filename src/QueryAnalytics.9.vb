@@ -22,12 +22,12 @@ Partial Public Class QueryAnalytics
             Dim SelectItems As String
             Dim StartLineNumber As Integer
 
-            ' A FROM followed by a space, line feed or tab must exist. With Varstrt at -1, the
+            ' A FROM followed by a space, "^" (the end of its line) or tab must exist. With Varstrt at -1, the
             ' Substring passed to InAInnerFrom throws and the catch ends the sub with nothing
             ' recorded.
             Varstrt = FromText.ToUpper.IndexOf("FROM ")
             If Varstrt = -1 Then
-                Varstrt = FromText.ToUpper.IndexOf("FROM" & vbLf)
+                Varstrt = FromText.ToUpper.IndexOf("FROM^")
             End If
             If Varstrt = -1 Then
                 Varstrt = FromText.ToUpper.IndexOf("FROM" & vbTab)
@@ -201,10 +201,10 @@ Partial Public Class QueryAnalytics
                 For varstrt2 = TStrt To TextStr.Length - 5
                     'Skip begin " FROM " THIS IS TOO REFINE, IT HAS OTHER USES.
                     Varstrt = varstrt2
-                    ' Only FROM followed by a space or tab starts table reading here, while
-                    ' InnerSelect also accepts a line feed.
-                    If TextStr.ToUpper.Substring(Varstrt, 5) = "FROM " Or TextStr.ToUpper.Substring(Varstrt, 5) = "FROM" & vbTab Then
-                        lpStrt = TextStr.ToUpper.IndexOf("FROM") + 4
+                    ' FROM followed by a space, a tab or "^" starts table reading here, as in
+                    ' InnerSelect.
+                    If TextStr.ToUpper.Substring(Varstrt, 5) = "FROM " Or TextStr.ToUpper.Substring(Varstrt, 5) = "FROM" & vbTab Or TextStr.ToUpper.Substring(Varstrt, 5) = "FROM^" Then
+                        lpStrt = TextStr.ToUpper.IndexOf("FROM", Varstrt) + 4
                         WhileVar = True
 
                         ' i is moved forward inside the body to skip text; the loop limit was
@@ -221,6 +221,8 @@ Partial Public Class QueryAnalytics
                             'ignore inside of parentheses
                             If strchar = "(" Then
                                 i = TextStr.IndexOf(")", i) + 1 'Move up the pointer of i, don't process the characters inbetween.
+                                ' With no ")" after it, the rest of the text is inside it.
+                                If i = 0 Then Exit For
                                 strchar = TextStr.Substring(i, 1)
                             End If
 
@@ -360,11 +362,10 @@ Partial Public Class QueryAnalytics
                                         End If
 
                                     ElseIf CharPos <> 0 And WhileVar = False And HasChars Then
-                                        ' Or evaluates every operand, so each Substring runs even
-                                        ' after a match. With fewer than 8 characters left from i,
-                                        ' one of them throws and the catch ends the sub, leaving
-                                        ' the pending table unrecorded.
-                                        If TextStr.Substring(i, 1) = ";" Or TextStr.Substring(i, 6).ToUpper = "WHERE " Or TextStr.Substring(i, 7).ToUpper = "SELECT " Or TextStr.Substring(i, 6).ToUpper = "INNER " Or TextStr.Substring(i, 5).ToUpper = "LEFT " Or TextStr.Substring(i, 6).ToUpper = "ALTER " Or TextStr.Substring(i, 4).ToUpper = "AND " Or TextStr.Substring(i, 6).ToUpper = "BEGIN " Or TextStr.Substring(i, 4).ToUpper = "CASE" Or TextStr.Substring(i, 7).ToUpper = "CREATE " Or TextStr.Substring(i, 6).ToUpper = "CURSOR" Or TextStr.Substring(i, 7).ToUpper = "DELETE " Or TextStr.Substring(i, 3).ToUpper = "OR " Or TextStr.Substring(i, 2).ToUpper = "--" Or TextStr.Substring(i, 1).ToUpper = "'" Or TextStr.Substring(i, 7).ToUpper = "HAVING " Or TextStr.Substring(i, 6).ToUpper = "ORDER " Or TextStr.Substring(i, 7).ToUpper = "UPDATE " Or TextStr.Substring(i, 5).ToUpper = "JOIN " Or TextStr.Substring(i, 5).ToUpper = "OPEN " Or TextStr.Substring(i, 5).ToUpper = "INTO " Or TextStr.Substring(i, 6).ToUpper = "UNION " Or TextStr.Substring(i, 6).ToUpper = "OUTER " Or TextStr.Substring(i, 8).ToUpper = "GROUP BY" Or TextStr.Substring(i, 3).ToUpper = "IF " Then
+                                        ' Mid gives the characters that are left, so an alias
+                                        ' that ends the text is read, and its table is recorded
+                                        ' after the scan.
+                                        If Mid(TextStr, i + 1, 1) = ";" Or Mid(TextStr.ToUpper, i + 1, 6) = "WHERE " Or Mid(TextStr.ToUpper, i + 1, 7) = "SELECT " Or Mid(TextStr.ToUpper, i + 1, 6) = "INNER " Or Mid(TextStr.ToUpper, i + 1, 5) = "LEFT " Or Mid(TextStr.ToUpper, i + 1, 6) = "ALTER " Or Mid(TextStr.ToUpper, i + 1, 4) = "AND " Or Mid(TextStr.ToUpper, i + 1, 6) = "BEGIN " Or Mid(TextStr.ToUpper, i + 1, 4) = "CASE" Or Mid(TextStr.ToUpper, i + 1, 7) = "CREATE " Or Mid(TextStr.ToUpper, i + 1, 6) = "CURSOR" Or Mid(TextStr.ToUpper, i + 1, 7) = "DELETE " Or Mid(TextStr.ToUpper, i + 1, 3) = "OR " Or Mid(TextStr.ToUpper, i + 1, 2) = "--" Or Mid(TextStr.ToUpper, i + 1, 1) = "'" Or Mid(TextStr.ToUpper, i + 1, 7) = "HAVING " Or Mid(TextStr.ToUpper, i + 1, 6) = "ORDER " Or Mid(TextStr.ToUpper, i + 1, 7) = "UPDATE " Or Mid(TextStr.ToUpper, i + 1, 5) = "JOIN " Or Mid(TextStr.ToUpper, i + 1, 5) = "OPEN " Or Mid(TextStr.ToUpper, i + 1, 5) = "INTO " Or Mid(TextStr.ToUpper, i + 1, 6) = "UNION " Or Mid(TextStr.ToUpper, i + 1, 6) = "OUTER " Or Mid(TextStr.ToUpper, i + 1, 8) = "GROUP BY" Or Mid(TextStr.ToUpper, i + 1, 3) = "IF " Then
                                             AliasMode = False
 
                                             Table_Names_Array(Colcnt, 0) = TableName

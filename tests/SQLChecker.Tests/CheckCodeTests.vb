@@ -73,6 +73,39 @@ Public Class CheckCodeTests
     End Sub
 
     <Fact>
+    Public Sub CheckRelationsReadsEveryLayoutOfASelect()
+        Dim Form = ConnectedForm("")
+        For Each Query In {
+            (Lines:={"SELECT", "    c.Name", "FROM Customers c WHERE c.Region = 5"}, Table:="Customers | c | 2", Relation:="c.Region | 5 | 2"),
+            (Lines:={"SELECT c.Name FROM", "    Customers c", "WHERE c.Region = 5"}, Table:="Customers | c | 1", Relation:="c.Region | 5 | 2"),
+            (Lines:={"DECLARE @sql varchar(100)", "SELECT @sql = 'SELECT 1'", "SELECT c.Name FROM Customers c WHERE c.Region = 5"}, Table:="Customers | c | 2", Relation:="c.Region | 5 | 2"),
+            (Lines:={"SELECT x.Name FROM (SELECT c.Name FROM Customers c) x WHERE x.Name = 'a'"}, Table:="Customers | c | 0", Relation:="x.Name | 'a' | 0"),
+            (Lines:={"SELECT o.DateFrom FROM Orders o WHERE o.ValidFrom = 1"}, Table:="Orders | o | 0", Relation:="o.ValidFrom | 1 | 0")}
+            Form.RichTextBox1.Text = Code(Query.Lines)
+            Assert.Empty(CheckCode(Form, Form.ChkboxRelations))
+            Assert.Equal({Query.Table}, Rows(Form.DG_TableNames))
+            Assert.Equal({Query.Relation}, Rows(Form.DG_Relations))
+        Next
+
+        ' A derived table whose WHERE holds a sub-query: each table once.
+        Form.RichTextBox1.Text = "SELECT x.OrderID FROM (SELECT o.OrderID FROM Orders o WHERE o.CustomerID IN " &
+                                 "(SELECT c.CustomerID FROM Customers c WHERE c.Region = 5)) x WHERE x.OrderID = 1"
+        Assert.Empty(CheckCode(Form, Form.ChkboxRelations))
+        Assert.Equal({"Orders | o | 0", "Customers | c | 0"}, Rows(Form.DG_TableNames))
+
+        ' A concatenated dynamic query, and declarations of the types that a scan may miss.
+        Form.RichTextBox1.Text = Code(
+            "DECLARE @Rate float", "DECLARE @Ratio real", "DECLARE @Day date",
+            "SELECT @sql = 'SELECT Name FROM Customers WHERE City = ' + @City",
+            "SELECT c.Name FROM Customers c WHERE c.Region = 5 AND c.City = @City",
+            "CREATE TABLE #Work0 (Col9 int)",
+            "DECLARE @Picked TABLE (OrderID int)")
+        Assert.Empty(CheckCode(Form, Form.ChkboxRelations))
+        Assert.Equal({"@Rate | float | 0", "@Ratio | real | 1", "@Day | date | 2"}, Rows(Form.DG_Variables).Take(3))
+        Assert.Equal({"#Work0 | Col9 | int", "@Picked | OrderID | int"}, Rows(Form.DG_Columns).Take(2))
+    End Sub
+
+    <Fact>
     Public Sub CheckScansReadsProcedureHeadersAndTheEndOfTheText()
         Dim Form = ConnectedForm("")
         For Each Batch In {

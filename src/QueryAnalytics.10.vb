@@ -354,6 +354,8 @@ Partial Public Class QueryAnalytics
                     dr.Close()
                 End If
             Catch ex As Exception
+                ' A reader left open would fail every later command on the connection.
+                If dr IsNot Nothing Then dr.Close()
             End Try
         Next
     End Sub
@@ -431,6 +433,8 @@ Partial Public Class QueryAnalytics
                     dr.Close()
                 End If
             Catch ex As Exception
+                ' A reader left open would fail every later command on the connection.
+                If dr IsNot Nothing Then dr.Close()
             End Try
         Next
     End Sub

@@ -334,6 +334,8 @@ Partial Public Class QueryAnalytics
                 Loop
                 sdr.Close()
             Catch ex As Exception
+                ' Plan rows read so far stay; the reader is closed so the connection is free.
+                If sdr IsNot Nothing Then sdr.Close()
                 sdr = Nothing
             End Try
             cmdCreateView.Dispose()

@@ -47,6 +47,26 @@ Public Class RulesTests
     End Sub
 
     <Fact>
+    Public Sub AFailedCatalogReadLeavesTheConnectionFreeForTheNext()
+        Dim Form = PreparedForm()
+        Dim Tables = CType(PrivateField(Form, "Table_Names_Array"), String(,))
+        Tables(0, 0) = "Orders"
+        ' The column array is full, so the first row read overflows it.
+        SetPrivateField(Form, "ColRecCount", 5001)
+        CallPrivate(Form, "GetColumns")
+        CallPrivate(Form, "GetIndexedColumns")
+        Assert.Equal({"Orders | IX_Orders_OrderDate | OrderDate"}, TableRows(PrivateField(Form, "dtx")))
+
+        Tables(0, 0) = "Customers"
+        ' Now the index array is full.
+        SetPrivateField(Form, "ColRecCount", 0)
+        SetPrivateField(Form, "IdxRecCount", 501)
+        CallPrivate(Form, "GetIndexedColumns")
+        CallPrivate(Form, "GetColumns")
+        Assert.Contains("Customers | Region | char", TableRows(PrivateField(Form, "dtc")))
+    End Sub
+
+    <Fact>
     Public Sub VariablesAreDeclarationsAndTypesFallIntoCategories()
         Dim Form = PreparedForm()
         Form.RichTextBox1.Text = "DECLARE @Count int^0" & vbLf & "DECLARE @Name varchar(50)^1" & vbLf & "SET @Count = 1^2" & vbLf &

@@ -148,9 +148,9 @@ Partial Public Class QueryAnalytics
     ''' </summary>
     Private Sub CmdDropServer_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdDropServer.Click
 
-        Const Maxrows As Integer = 100
-        ' Bounds (100, 0) give 101 slots, indices 0 to 100, for the lines that are kept.
-        Dim SaveArray(Maxrows, 0) As String
+        ' One slot for each line of the file, and one more for the copy loop's read past the last
+        ' kept line.
+        Dim SaveArray(IO.File.ReadAllLines(g_strINIFilePath).Length, 0) As String
         Dim line As String
         Dim loopcount As Integer = 0
         Dim copycount As Integer

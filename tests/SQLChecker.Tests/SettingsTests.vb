@@ -32,6 +32,13 @@ Public Class SettingsTests
         Assert.Equal({"Key1=abc", "[SERVERS]", "beta", ""}, File.ReadAllLines(g_strINIFilePath))
         Assert.Equal({"beta"}, Servers(Form))
         Assert.Equal("", Form.CboServer.Text)
+
+        Dim Many = Enumerable.Range(1, 150).Select(Function(i) "server" & i).ToArray()
+        File.WriteAllLines(g_strINIFilePath, {"Key1=abc", "[SERVERS]"}.Concat(Many))
+        Form.CboServer.Text = "server7"
+        Click(Form.CmdDropServer)
+        Assert.Equal(149, Servers(Form).Length)
+        Assert.DoesNotContain("server7", Servers(Form))
     End Sub
 
     <Fact>

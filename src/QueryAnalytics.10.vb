@@ -231,7 +231,7 @@ Partial Public Class QueryAnalytics
                                     Mid(NewString.ToUpper, TCnt2, 9) = "VARBINARY" Or _
                                     Mid(NewString.ToUpper, TCnt2, 5) = "IMAGE" Or _
                                     Mid(NewString.ToUpper, TCnt2, 6) = "CURSOR" Or _
-                                    Mid(NewString.ToUpper, TCnt2, 11) = "SQL VARIANT" Or _
+                                    Mid(NewString.ToUpper, TCnt2, 11) = "SQL_VARIANT" Or _
                                     Mid(NewString.ToUpper, TCnt2, 5) = "TABLE" Or _
                                     Mid(NewString.ToUpper, TCnt2, 9) = "TIMESTAMP" Or _
                                     Mid(NewString.ToUpper, TCnt2, 16) = "UNIQUEIDENTIFIER" Or _

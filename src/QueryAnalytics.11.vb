@@ -13,8 +13,9 @@ Partial Public Class QueryAnalytics
             ' previous batch's declarations.
             SaveDeclares = " "
             SendText = ClearComments(SendText)
-            SendText = Regex.Replace(SendText, vbTab + "GO", " " + "/*GO*/" + " ", RegexOptions.IgnoreCase)
-            SendText = Regex.Replace(SendText, vbLf + "GO", vbLf + "/*GO*/" + " ", RegexOptions.IgnoreCase)
+            ' Only GO as a whole word separates batches; GOTO and names such as Goods stay.
+            SendText = Regex.Replace(SendText, vbTab + "GO\b", " " + "/*GO*/" + " ", RegexOptions.IgnoreCase)
+            SendText = Regex.Replace(SendText, vbLf + "GO\b", vbLf + "/*GO*/" + " ", RegexOptions.IgnoreCase)
             SendText = Regex.Replace(SendText, "SET ANSI_NULLS ON", " ", RegexOptions.IgnoreCase)
             SendText = Regex.Replace(SendText, "SET QUOTED_IDENTIFIER ON", " ", RegexOptions.IgnoreCase)
             SendText = Regex.Replace(SendText, "SET ANSI_NULLS OFF", " ", RegexOptions.IgnoreCase)
@@ -415,7 +416,7 @@ Partial Public Class QueryAnalytics
                                     ParseQuery = False
                                 ElseIf Textin.Substring(j, 1) = "#" Then
                                     HashTagPresent = True
-                                ElseIf Textin.Substring(j, 6).ToUpper = "SELECT" Or Textin.Substring(j, 6).ToUpper = "INSERT" Or Textin.Substring(j, 6).ToUpper = "UPDATE" Or Textin.Substring(j, 6).ToUpper = "DELETE" Or Textin.Substring(j, 2).ToUpper = "IF" Or Textin.Substring(j, 5).ToUpper = "BEGIN" Or Textin.Substring(j, 5).ToUpper = "ALTER" Or Textin.Substring(j, 4).ToUpper = "EXEC" Or Textin.Substring(j, 6).ToUpper = "CREATE" Or Textin.Substring(j, 6).ToUpper = "--999" Or Textin.Substring(j, 4).ToUpper = "SET " Then
+                                ElseIf Textin.Substring(j, 6).ToUpper = "SELECT" Or Textin.Substring(j, 6).ToUpper = "INSERT" Or Textin.Substring(j, 6).ToUpper = "UPDATE" Or Textin.Substring(j, 6).ToUpper = "DELETE" Or Textin.Substring(j, 2).ToUpper = "IF" Or Textin.Substring(j, 5).ToUpper = "BEGIN" Or Textin.Substring(j, 5).ToUpper = "ALTER" Or Textin.Substring(j, 4).ToUpper = "EXEC" Or Textin.Substring(j, 6).ToUpper = "CREATE" Or Textin.Substring(j, 5).ToUpper = "--999" Or Textin.Substring(j, 4).ToUpper = "SET " Then
                                     ParseQuery = True
                                 End If
                                 If tmpLeft = "RIGHT" And Not PlusPresent And ParseQuoteCount > 0 Then

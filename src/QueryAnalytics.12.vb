@@ -278,7 +278,7 @@ Partial Public Class QueryAnalytics
                     End If
                 Next searchstart2
 
-                If Not (Textin.ToUpper.Substring(startindex, 6) = "ELECTI") And Not nokill Then
+                If Not (Textin.ToUpper.Substring(startindex + 1, 6) = "ELECTI") And Not nokill Then
                     For searchstart2 = startindex + 6 To TextLen
                         If Textin.Substring(searchstart2, 1) = "(" Then ParenCount = ParenCount + 1
                         If Textin.Substring(searchstart2, 1) = ")" Then ParenCount = ParenCount - 1

@@ -252,6 +252,8 @@ Partial Public Class QueryAnalytics
             Return
         End Try
 
+        ' UpdateProgress's DoEvents lets clicks through, so Check Code is off until this run ends.
+        CmdQAAll.Enabled = False
         ProgressBar1.Value = 0
 
         RichTextBox2.Clear()
@@ -317,6 +319,7 @@ Partial Public Class QueryAnalytics
         ' When cleaning sets this flag, the run stops before any check, with the new empty tables
         ' already in place.
         If NoProcessFlag = True Then
+            CmdQAAll.Enabled = True
             Return
         End If
         'Get the temp table columns
@@ -360,6 +363,7 @@ Partial Public Class QueryAnalytics
         LoadTextBox2()
 
         UpdateProgress(100, "Done")
+        CmdQAAll.Enabled = True
         LblStatus.Text = "Scroll through the upper text box and look for errors. Place your cursor on a line to get the line number."
 
         Refresh()

@@ -15,8 +15,8 @@ Partial Public Class QueryAnalytics
                 FPointer1 = Cleantext.ToUpper.IndexOf("ALTER FUNCTION", CPointer + 1)
                 APointer2 = Cleantext.ToUpper.IndexOf("CREATE PROCEDURE", CPointer + 1)
                 FPointer2 = Cleantext.ToUpper.IndexOf("CREATE FUNCTION", CPointer + 1)
-                If FPointer1 < APointer1 And (FPointer1 <> -1) Then APointer1 = FPointer1
-                If FPointer2 < APointer2 And (FPointer2 <> -1) Then APointer2 = FPointer2
+                If (FPointer1 < APointer1 Or APointer1 = -1) And (FPointer1 <> -1) Then APointer1 = FPointer1
+                If (FPointer2 < APointer2 Or APointer2 = -1) And (FPointer2 <> -1) Then APointer2 = FPointer2
                 ' NPointer becomes the earliest of the four headers that was found, with -1
                 ' ignored. When none is found, it becomes the text length and the loop ends.
                 If APointer1 < Cleantext.Length And (APointer1 <> -1) Then NPointer = APointer1 Else NPointer = Cleantext.Length

@@ -65,9 +65,9 @@ Partial Public Class QueryAnalytics
 
                         HiLightLineNumber(LineCounter, "Yellow")
                     End If
-                    ' Skips 11 characters whether or not a finding was added: the 8 of " CURSOR "
-                    ' plus 3 more.
-                    i += 10
+                    ' Skips the 8 characters of " CURSOR " whether or not a finding was added, so a
+                    ' line feed right after them is still counted.
+                    i += 7
 
                     'check for Upper() function
                 ElseIf Chunk.Substring(i, 7) = " UPPER(" Then

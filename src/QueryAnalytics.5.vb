@@ -59,22 +59,24 @@ Partial Public Class QueryAnalytics
             textin = Regex.Replace(textin, vbLf & "WHEN ", vbLf & "RSV ", RegexOptions.IgnoreCase)
             textin = Regex.Replace(textin, vbLf & "THEN ", vbLf & "RSV ", RegexOptions.IgnoreCase)
 
-            ' The tab itself is replaced by a space.
+            ' The tab itself is replaced by a space. As after a line feed, a keyword other than
+            ' WHERE needs its trailing space, so ORDER or a name such as ONE_ID is not cut at OR
+            ' or ON.
             textin = Regex.Replace(textin, vbTab & "WHERE", " RSV ", RegexOptions.IgnoreCase)
-            textin = Regex.Replace(textin, vbTab & "INNER", " RSV ", RegexOptions.IgnoreCase)
-            textin = Regex.Replace(textin, vbTab & "LEFT", " RSV ", RegexOptions.IgnoreCase)
-            textin = Regex.Replace(textin, vbTab & "AND", " RSV ", RegexOptions.IgnoreCase)
-            textin = Regex.Replace(textin, vbTab & "CASE", " RSV ", RegexOptions.IgnoreCase)
-            textin = Regex.Replace(textin, vbTab & "OR", " RSV ", RegexOptions.IgnoreCase)
-            textin = Regex.Replace(textin, vbTab & "ON", " RSV ", RegexOptions.IgnoreCase)
-            textin = Regex.Replace(textin, vbTab & "HAVING", " RSV ", RegexOptions.IgnoreCase)
-            textin = Regex.Replace(textin, vbTab & "ORDER", " RSV ", RegexOptions.IgnoreCase)
-            textin = Regex.Replace(textin, vbTab & "JOIN", " RSV ", RegexOptions.IgnoreCase)
-            textin = Regex.Replace(textin, vbTab & "INTO", " RSV ", RegexOptions.IgnoreCase)
-            textin = Regex.Replace(textin, vbTab & "UNION", " RSV ", RegexOptions.IgnoreCase)
-            textin = Regex.Replace(textin, vbTab & "END", " RSV ", RegexOptions.IgnoreCase)
-            textin = Regex.Replace(textin, vbTab & "WHEN", " RSV ", RegexOptions.IgnoreCase)
-            textin = Regex.Replace(textin, vbTab & "THEN", " RSV ", RegexOptions.IgnoreCase)
+            textin = Regex.Replace(textin, vbTab & "INNER ", " RSV ", RegexOptions.IgnoreCase)
+            textin = Regex.Replace(textin, vbTab & "LEFT ", " RSV ", RegexOptions.IgnoreCase)
+            textin = Regex.Replace(textin, vbTab & "AND ", " RSV ", RegexOptions.IgnoreCase)
+            textin = Regex.Replace(textin, vbTab & "CASE ", " RSV ", RegexOptions.IgnoreCase)
+            textin = Regex.Replace(textin, vbTab & "OR ", " RSV ", RegexOptions.IgnoreCase)
+            textin = Regex.Replace(textin, vbTab & "ON ", " RSV ", RegexOptions.IgnoreCase)
+            textin = Regex.Replace(textin, vbTab & "HAVING ", " RSV ", RegexOptions.IgnoreCase)
+            textin = Regex.Replace(textin, vbTab & "ORDER ", " RSV ", RegexOptions.IgnoreCase)
+            textin = Regex.Replace(textin, vbTab & "JOIN ", " RSV ", RegexOptions.IgnoreCase)
+            textin = Regex.Replace(textin, vbTab & "INTO ", " RSV ", RegexOptions.IgnoreCase)
+            textin = Regex.Replace(textin, vbTab & "UNION ", " RSV ", RegexOptions.IgnoreCase)
+            textin = Regex.Replace(textin, vbTab & "END ", " RSV ", RegexOptions.IgnoreCase)
+            textin = Regex.Replace(textin, vbTab & "WHEN ", " RSV ", RegexOptions.IgnoreCase)
+            textin = Regex.Replace(textin, vbTab & "THEN ", " RSV ", RegexOptions.IgnoreCase)
 
             'replace reserved words that are followed by a caret
             textin = Regex.Replace(textin, "WHERE\^", " RSV ^", RegexOptions.IgnoreCase)

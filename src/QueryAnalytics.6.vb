@@ -407,9 +407,11 @@ Endrelation:    Left_Variable_String = ""
             Dim NULL_SUBSTRING As String
             Left_Parentheses_index = invalue.IndexOf("(")
             Right_Parentheses_Index = invalue.IndexOf(")")
+            ' A right side has lost its trailing ")" already, so the text then runs to the end.
+            If Right_Parentheses_Index = -1 Then Right_Parentheses_Index = invalue.Length
             ' Takes the text between the first "(" and the first ")". In "ISNUMERIC(A.ID)" they
             ' are at 9 and 14, giving Substring(10, 4) = "A.ID". With nested calls the result
-            ' stops at the inner ")". A missing ")" throws and returns "".
+            ' stops at the inner ")".
             NULL_SUBSTRING = invalue.Substring(Left_Parentheses_index + 1, Right_Parentheses_Index - (Left_Parentheses_index + 1))
             Return NULL_SUBSTRING
         Catch
@@ -429,6 +431,8 @@ Endrelation:    Left_Variable_String = ""
 
         ' initialize cn
         Try
+            ' The connection of an earlier connect is closed before it is replaced.
+            If cn IsNot Nothing Then cn.Close()
             cn = New SqlConnection()
             ' This uses Windows authentication against master. Pooling is off, so each connect
             ' opens its own physical connection. The server name goes into the string unchanged.
@@ -707,10 +711,10 @@ Endrelation:    Left_Variable_String = ""
                             ' Or evaluates all three tests, so each needs six characters from idx.
                             ' Past the end Substring throws and the empty Catch ends the whole
                             ' pass.
-                            If MarkedTextBox.Substring(idx, 4) = "RSV " Or MarkedTextBox.Substring(idx, 4) = "RSV^" Or MarkedTextBox.Substring(idx, 6) = "SELECT" Then
+                            If MarkedTextBox.Substring(idx, 4) = "RSV " Or MarkedTextBox.Substring(idx, 4) = "RSV^" Or MarkedTextBox.Substring(idx, 6).ToUpper = "SELECT" Then
                                 ' get the left variable string of characters before the < > = !
                                 column_indexes_unchanged = True ' reset values
-                                If MarkedTextBox.Substring(idx, 6) = "SELECT" Then
+                                If MarkedTextBox.Substring(idx, 6).ToUpper = "SELECT" Then
                                     ' Walk back from a nested SELECT. A "(" met before any
                                     ' character from the set marks a subquery, which is scanned
                                     ' through. Any listed character met first means this SELECT

@@ -272,10 +272,8 @@ Partial Public Class QueryAnalytics
 
     End Sub
     Private Sub ChkPermissions()
-        Dim selFont As Font = RichTextBox1.SelectionFont
-        Dim Z2, Z3, curline, Linescanned As Integer
+        Dim Z2, Z3, curline As Integer
         Dim ccode As String
-        Linescanned = 1
         ccode = Cleantext.ToUpper
         Z2 = ccode.Length
         Try
@@ -349,10 +347,8 @@ Partial Public Class QueryAnalytics
 
     End Sub
     Private Sub ChkForUpdates()
-        Dim selFont As Font = RichTextBox1.SelectionFont
         Dim ccode As String
-        Dim Z2, Z3, curline, Linescanned As Integer
-        Linescanned = 1
+        Dim Z2, Z3, curline As Integer
         ccode = Cleantext.ToUpper
         Z2 = ccode.Length
         Try

@@ -11,8 +11,7 @@ Partial Public Class QueryAnalytics
         Dim HoldLineNum, Pass1Test, Pass0Test, ParenCount, SELECT_FIRST, newlinepos As Integer
         Dim buff, buff2 As String
         Dim theletter As Char
-        Dim TextCap, TextStart, NotComma, LetterFound, quoteCheck As Boolean
-        Dim Place_Holder As Font = RichTextBox1.SelectionFont
+        Dim TextCap, TextStart, NotComma As Boolean
 
 
         Try
@@ -21,7 +20,6 @@ Partial Public Class QueryAnalytics
             Omit_Countr = 0
             TextStart = False
             NotComma = False
-            quoteCheck = False
 
             newlinepos = FromText.ToUpper.IndexOf("FROM ")
             If newlinepos = -1 Then newlinepos = FromText.ToUpper.IndexOf("FROM^")
@@ -151,8 +149,6 @@ Partial Public Class QueryAnalytics
                                 Pass1Test = InStr("ABCDEFGHIJKLMNOPQRSTUVWXYZabcdefghijklmnopqrstuvwxyz", theletter)
 
                                 If Pass1Test <> Nothing Then
-                                    LetterFound = True
-
                                     runpointer2 = FromTextPlus.IndexOf(" ", PassCount)
                                     If runpointer2 = -1 Then
                                         runpointer2 = FromTextPlus.IndexOf(vbLf, PassCount)

@@ -159,19 +159,12 @@ Partial Public Class QueryAnalytics
         Dim TableAlias As String
         Dim TableName As String
 
-        Dim FntMain As Drawing.Font
-        FntMain = RichTextBox1.SelectionFont
-
         Dim i As Integer
         Dim Varstrt As Integer
-        Dim Cnt As Integer
         Dim AliasMode As Boolean
         Dim TableMode As Boolean
         Dim HasChars As Boolean
         Dim TextStr As String
-        Dim TableOnly As Boolean
-        Dim bTableOnly As Boolean
-        Dim UpperTableOnly As Boolean
         Dim strchar As Char
         Dim LineNumber As Integer
         Dim TableStart As Integer
@@ -185,18 +178,13 @@ Partial Public Class QueryAnalytics
             LineNumber = 0
             HasChars = False
             TableMode = False
-            TableOnly = False
 
             Varstrt = FromText.ToUpper.IndexOf("FROM") 'Get start of from 
-            Cnt = FromText.Length
 
             'Patterns: FROM TABLE a 
             TextStr = FromText 'Bascically,  TextStr = FromText 
             TStrt = TextStr.ToUpper.IndexOf("FROM") 'Get start of from
             If TStrt >= 0 Then
-                UpperTableOnly = False
-                bTableOnly = False
-
                 ' Stops 5 short of the end so Substring(Varstrt, 5) always has five characters.
                 For varstrt2 = TStrt To TextStr.Length - 5
                     'Skip begin " FROM " THIS IS TOO REFINE, IT HAS OTHER USES.

@@ -138,7 +138,6 @@ Partial Public Class QueryAnalytics
         Dim Scantype As Integer
         Dim TCnt As Integer
         Dim TCnt2 As Integer
-        Dim SourceFont As Drawing.Font = RichTextBox1.SelectionFont
         Dim CurrentTextLen As Integer
         Dim IsCast As Boolean
         Dim TestChar As Char
@@ -278,13 +277,10 @@ Partial Public Class QueryAnalytics
         Dim dr As System.Data.SqlClient.SqlDataReader
         Dim qlen As Integer
         Dim DoesQueryExist2 As Integer
-        Dim DBClosed As Boolean
-        Dim TableCnt2 As Integer
         Dim TempTableName As String
         Dim Pound_Pos As Integer
         For TableCnt = 0 To 250
             Try
-                TableCnt2 = TableCnt
                 TempTableName = Table_Names_Array(TableCnt, 0)
                 ' Unfilled array slots are Nothing, which VB compares equal to "", so the loop
                 ' ends at the first row SearchForJoinedTables did not fill.
@@ -341,9 +337,7 @@ Partial Public Class QueryAnalytics
                     cmd.CommandText = "use [" & DBName.Replace("[", "").Replace("]", "") & "];  select so.name,sc.name, st.name   from sysobjects so, syscolumns sc, systypes st  where(sc.id = so.id)  and st.xusertype = sc.xtype  and so.name = '" & TempTableName.Replace("'", "''") & "'  order by sc.colid "
 
                     dr = cmd.ExecuteReader()
-                    DBClosed = False
                     While dr.Read()
-                        DBClosed = True
                         ' ColRecCount is not reset here, so columns from every call accumulate.
                         Columns_Array(ColRecCount, 0) = dr(0)
                         Columns_Array(ColRecCount, 1) = dr(1)
@@ -372,12 +366,10 @@ Partial Public Class QueryAnalytics
         Dim dr As System.Data.SqlClient.SqlDataReader
         Dim qlen As Integer
         Dim DoesQueryExist2 As Integer
-        Dim TableCnt2 As Integer
         Dim TempTableName As String
         Dim cmd As System.Data.SqlClient.SqlCommand
         For TableCnt = 0 To 500
             Try
-                TableCnt2 = TableCnt
                 TempTableName = Table_Names_Array(TableCnt, 0)
                 If TempTableName = "" Then
                     Exit Sub

@@ -200,10 +200,7 @@ Partial Public Class QueryAnalytics
     ''' </summary>
     Private Sub LoadDropDowns()
 
-        Const Maxrows As Integer = 100
-        Dim SaveArray(Maxrows, 0) As String
         Dim line As String
-        Dim loopcount As Integer = 0
 
         ' Reset so that lines before the marker are ignored on every reload.
         blnStartServers = False
@@ -215,7 +212,6 @@ Partial Public Class QueryAnalytics
         line = sr.ReadLine
         Do While Not (line Is Nothing)
 
-            loopcount = loopcount + 1
             If blnStartServers = True Then
                 If (line.Length > 0) And Not (line = Chr(13) + Chr(10)) Then
                     CboServer.Items.Add(line)
@@ -237,9 +233,6 @@ Partial Public Class QueryAnalytics
     ''' Runs the selected checks over the code in a fixed order and shows the results.
     ''' </summary>
     Private Sub CmdQAAll_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles CmdQAAll.Click
-
-        Dim SavedFont As Font
-        SavedFont = RichTextBox1.SelectionFont
 
         'First things first Keep that fucking connection alive!
         Try

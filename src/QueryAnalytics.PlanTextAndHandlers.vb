@@ -145,7 +145,6 @@ Partial Public Class QueryAnalytics
     Private Function FindDeclares(ByVal Textin As String) As String
 
         Dim i As Integer
-        Dim Y As String
         Dim cursorflag As Integer
         Dim TextLen As Integer
         Dim searchstart As Integer
@@ -167,7 +166,6 @@ Partial Public Class QueryAnalytics
                 cursorflag = Textin.ToUpper.IndexOf("DECLARE", searchstart)
                 If cursorflag = -1 Then Exit For
                 searchstart = cursorflag
-                Y = Textin.Substring(searchstart + 7, 1)
 
                 ' Only DECLARE followed by a line feed or space is collected; anything else skips
                 ' past the seven letters.
@@ -409,7 +407,6 @@ Partial Public Class QueryAnalytics
             Dim next_line_start As Integer
             Dim current_location As Integer = 0
             Dim next_comment As Integer = 0
-            Dim nesting_count As Integer = 0
 
             NoProcessFlag = False
 

@@ -201,7 +201,6 @@ Partial Public Class QueryAnalytics
                         If DeclareString.Substring(i, 1) = "@" Then EqualsFound = False
                         If DeclareString.Substring(i, 1) = "," Then EqualsFound = False
                         If EqualsFound Then
-                            Dim CommentFound As String = DeclareString.Substring(i, 1)
                             DeclareString = DeclareString.Substring(0, i) + " " + DeclareString.Substring(i + 1, AsPosition - (i + 1))
                         End If
                         AsPosition = DeclareString.Length
@@ -351,7 +350,6 @@ Partial Public Class QueryAnalytics
     Private Function RemoveTempQueries(ByVal Textin As String) As String
         Try
             Dim tmpLeft As String
-            tmpLeft = Left
             RemoveTempQueries = Textin
             Dim SearchPos As Integer = 0
             ' The padding keeps the fixed-length Substring reads below inside the string at its

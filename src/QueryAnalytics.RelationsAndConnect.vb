@@ -7,11 +7,11 @@ Partial Public Class QueryAnalytics
 
     Private Sub CompareRelations()
         Try
-            Dim Historyidx As Integer, Left_Valid As Boolean, Right_Valid As Boolean
+            Dim Left_Valid As Boolean, Right_Valid As Boolean
             Dim Equal_Signidx As Integer, line_number As Integer
             Dim Left_Variable_String As String, Right_Variable_String As String
-            Dim Left_Variable_Table As String, Left_Variable_Column As String, Left_Variable_TYPE As String
-            Dim Right_Variable_Table As String, Right_Variable_Column As String, Right_Variable_TYPE As String
+            Dim Left_Variable_Table As String, Left_Variable_TYPE As String
+            Dim Right_Variable_Table As String, Right_Variable_TYPE As String
             ' At most 251 relations are handled, indexes 0 to 250, stopping at the first row with
             ' an empty left part. Any exception ends the pass through the empty Catch, including
             ' an index past the array's bound.
@@ -27,10 +27,8 @@ Partial Public Class QueryAnalytics
                 Right_Variable_String = Right_Variable_String.Trim
                 'reset vars
                 Left_Variable_Table = ""
-                Left_Variable_Column = ""
                 Left_Variable_TYPE = ""
                 Right_Variable_Table = ""
-                Right_Variable_Column = ""
                 Right_Variable_TYPE = ""
                 'Variable linenumber is the correct linenumber
                 line_number = Joined_Columns_Array(Loopidx, 2)
@@ -45,7 +43,6 @@ Partial Public Class QueryAnalytics
                 End If
                 'format right side
                 'right variable
-                Historyidx = Right_Variable_String.LastIndexOf(")")
                 ' Only a ")" in the last position triggers this, and TrimEnd then strips every
                 ' trailing one.
                 If Right_Variable_String.LastIndexOf(")") = Right_Variable_String.Length - 1 Then
@@ -348,11 +345,9 @@ Partial Public Class QueryAnalytics
 Endrelation:    Left_Variable_String = ""
                 Left_Variable_Table = ""
                 Left_Variable_TYPE = ""
-                Left_Variable_Column = ""
                 Right_Variable_String = ""
                 Right_Variable_Table = ""
                 Right_Variable_TYPE = ""
-                Right_Variable_Column = ""
                 '-------------------------------------------
                 Loopidx = Loopidx + 1
                 'moved Loop to outer area to work with GOTO statements.

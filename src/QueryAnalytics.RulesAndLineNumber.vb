@@ -9,14 +9,10 @@ Partial Public Class QueryAnalytics
     ''' </summary>
     Private Sub ChkRules()
 
-        Dim SaveFont As System.Drawing.Font
         Dim LineCounter, CodeLen As Integer
         Dim Chunk As String
-        Dim iStart As Integer
 
-        SaveFont = RichTextBox1.SelectionFont
         'check the code for common errors
-        iStart = 1
 
         ' Upper-casing once lets every pattern below be written in capitals and still match any
         ' casing.
@@ -337,24 +333,12 @@ Partial Public Class QueryAnalytics
             ' visible character.
             Dim pos As Point = New Point(0, 0)
 
-            ' Get the first and last visible line number
+            ' Get the first visible line number
 
             ' Get the index in text of the first visible character
             Dim firstIndex As Integer = RichTextBox1.GetCharIndexFromPosition(pos)
             ' Get the first line number
             Dim firstLine As Integer = RichTextBox1.GetLineFromCharIndex(firstIndex)
-
-            ' Set the location to the bottom right of the form's client area
-            pos.X = Me.ClientRectangle.Width
-            pos.Y = Me.ClientRectangle.Height
-
-            ' Get the index in text of the last visible character
-            Dim lastIndex As Integer = RichTextBox1.GetCharIndexFromPosition(pos)
-            ' Get the last line number
-            Dim lastLine As Integer = RichTextBox1.GetLineFromCharIndex(lastIndex)
-
-            ' Set line numbers
-            pos = RichTextBox1.GetPositionFromCharIndex(lastIndex)
 
             ' The Integer is converted to text implicitly.
             TxtLineNumber.Text = firstLine
@@ -403,24 +387,12 @@ Partial Public Class QueryAnalytics
 
         Dim pos As Point = New Point(0, 0)
 
-        ' Get the first and last visible line number
+        ' Get the first visible line number
 
         ' Get the index in text of the first visible character
         Dim firstIndex As Integer = RichTextBox1.GetCharIndexFromPosition(pos)
         ' Get the first line number
         Dim firstLine As Integer = RichTextBox1.GetLineFromCharIndex(firstIndex)
-
-        ' Set the location to the bottom right of the form's client area
-        pos.X = Me.ClientRectangle.Width
-        pos.Y = Me.ClientRectangle.Height
-
-        ' Get the index in text of the last visible character
-        Dim lastIndex As Integer = RichTextBox1.GetCharIndexFromPosition(pos)
-        ' Get the last line number
-        Dim lastLine As Integer = RichTextBox1.GetLineFromCharIndex(lastIndex)
-
-        ' Set line numbers
-        pos = RichTextBox1.GetPositionFromCharIndex(lastIndex)
 
         TxtLineNumber.Text = firstLine
 

@@ -117,7 +117,6 @@ Partial Public Class QueryAnalytics
 
             Dim myIndex As Integer
             Dim myIndex2 As Integer
-            Dim ActualTableName As String
             Dim DatabaseName As String
             Dim MyTableName As String
             Dim myTable_Array_Size As Integer
@@ -245,7 +244,6 @@ exit_find_function:
             Dim myVar As String = ""
             Dim myIndex As Integer
             Dim myIndex2 As Integer
-            Dim MyTableName As String
             Dim ret_name As String = VarType
 
             For index As Integer = 0 To 250
@@ -298,7 +296,6 @@ exit_find_function:
 
         Try
             Dim Table_Alias As String
-            Dim TableNmae As String
             Dim INT_POS_start As Short
 
             ' var must hold alias.column. Without a dot IndexOf gives -1, Substring throws, and
@@ -308,10 +305,6 @@ exit_find_function:
             Dim ret_type As String = ""
 
             Table_Alias = var.Substring(0, INT_POS_start)
-            TableNmae = var.Substring(INT_POS_start + 1)
-
-            TableNmae = TableNmae.Replace("]", "")
-            TableNmae = TableNmae.Replace("[", "")
 
             For index As Integer = 0 To 250
 

@@ -295,7 +295,7 @@ Partial Public Class QueryAnalytics
                             TableScan = ""
                         End If
                         If TableScan <> "" Then
-                            Dim Line As String = sdr.GetString(0).ToString
+                            Dim Line As String = sdr.GetString(0)
                             ' Adding 8 skips "OBJECT:(". For "OBJECT:([db].[dbo].[T1])" the third
                             ' "[" starts the table name, giving "T1". An unbracketed name ends at
                             ' the first space or ")", whichever comes first.

@@ -488,8 +488,8 @@ Endrelation:    Left_Variable_String = ""
             ' Catch.
             For indexm = 0 To strParseBuf.Length
                 ' Set the start position for each subsequent loop
-                iRet_Code = strParseBuf.ToUpper.IndexOf("CREATE TABLE", CInt(indexm))
-                iOffset = strParseBuf.ToUpper.IndexOf("DECLARE", CInt(indexm))
+                iRet_Code = strParseBuf.ToUpper.IndexOf("CREATE TABLE", indexm)
+                iOffset = strParseBuf.ToUpper.IndexOf("DECLARE", indexm)
                 If iRet_Code = -1 And iOffset = -1 Then Exit Sub
                 Dim iIndex As Integer = -1
                 If iOffset <> -1 Then
@@ -618,8 +618,7 @@ Endrelation:    Left_Variable_String = ""
                                 If nextColumn = True And count_parens = 1 Then
                                     'reset values
                                     current_column_type = "col"
-                                    ' The string "false" converts to False.
-                                    isEmptyColumn = "false"
+                                    isEmptyColumn = False
                                     ' Each column is stored both in Columns_Array at the next free
                                     ' row ColRecCount and in dtc as (table, column, type).
                                     ' ColRecCount is not reset here, so repeated runs append.
@@ -691,10 +690,10 @@ Endrelation:    Left_Variable_String = ""
                 Dim Operator_Index_Updated As Integer
                 ' A SELECT counts only when followed by a space, line feed, tab or "^". The
                 ' earliest of the four found is used, -1 meaning not found.
-                Dim Select_Index As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT ", CInt(index1))
-                Dim Select_Return_Index As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT" & Chr(10), CInt(index1))
-                Dim SELECT_TAB_INDEX As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT" & Chr(9), CInt(index1))
-                Dim SELECT_COLON_INDEX As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT" & Chr(94), CInt(index1))
+                Dim Select_Index As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT ", index1)
+                Dim Select_Return_Index As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT" & Chr(10), index1)
+                Dim SELECT_TAB_INDEX As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT" & Chr(9), index1)
+                Dim SELECT_COLON_INDEX As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT" & Chr(94), index1)
                 If Select_Return_Index <> -1 And (Select_Return_Index < Select_Index Or Select_Index = -1) Then Select_Index = Select_Return_Index
                 If SELECT_TAB_INDEX <> -1 And (SELECT_TAB_INDEX < Select_Index Or Select_Index = -1) Then Select_Index = SELECT_TAB_INDEX
                 If SELECT_COLON_INDEX <> -1 And (SELECT_COLON_INDEX < Select_Index Or Select_Index = -1) Then Select_Index = SELECT_COLON_INDEX

@@ -95,7 +95,7 @@ Partial Public Class QueryAnalytics
                 AmpLoc = textin.IndexOf("@", start, Z3)
                 EQLoc = textin.IndexOf("=", start, Z3)
                 AptCode = textin.IndexOf("'", start, Z3)
-                Apt2Code = textin.IndexOf(System.[Char].ConvertFromUtf32(10), start, Z3)
+                Apt2Code = textin.IndexOf(vbLf, start, Z3)
                 ' This only acts when '@', then '=', then a quote, then a line feed appear in that
                 ' order within the window. That is an assignment of a string literal to a
                 ' variable, such as @sql = 'select ...'.
@@ -153,7 +153,7 @@ Partial Public Class QueryAnalytics
                     ' Counts the line feeds from the statement start to LineEnd; the count ends
                     ' at the last line feed of the text.
                     While Z6 < LineEnd
-                        Z6 = textin.IndexOf(System.[Char].ConvertFromUtf32(10), Z6) + 1
+                        Z6 = textin.IndexOf(vbLf, Z6) + 1
                         If Z6 = 0 Then Exit While
                         LnCnt2 = LnCnt2 + 1
                     End While
@@ -167,7 +167,7 @@ Partial Public Class QueryAnalytics
                     ' to LineEnd.
                     For Z6 = 1 To LnCnt2
                         textin = textin.Remove(LineStart, asciicode - LineStart)
-                        LineStart = textin.IndexOf(System.[Char].ConvertFromUtf32(10), LineStart) + 1
+                        LineStart = textin.IndexOf(vbLf, LineStart) + 1
                         asciicode = textin.IndexOf("^", LineStart)
                     Next
                     ' The removals shorten the text, so the loop bound is refreshed.
@@ -214,7 +214,7 @@ Partial Public Class QueryAnalytics
                 ' An unterminated block comment ends the block pass, as in ClearComments.
                 If CmtEnd = 1 Then Exit While
                 Dim Z5 As Integer = CmtEnd
-                LNE = Cleantext.IndexOf(System.[Char].ConvertFromUtf32(10), Z2)
+                LNE = Cleantext.IndexOf(vbLf, Z2)
                 ' A comment on the last line, with no line feed after it, ends with the text.
                 If LNE = -1 Then LNE = Cleantext.Length
                 If LNE > CmtEnd - 2 Then LNE = CmtEnd - 2 'look for end of line characters.
@@ -222,7 +222,7 @@ Partial Public Class QueryAnalytics
                 While Z2 < CmtEnd
                     Cleantext = Cleantext.Remove(Z2, LNE - Z2)
                     Z2 = Z2 + 2
-                    LNE = Cleantext.IndexOf(System.[Char].ConvertFromUtf32(10), Z2)
+                    LNE = Cleantext.IndexOf(vbLf, Z2)
                     If LNE = -1 Then LNE = Cleantext.Length
                     Z = LNE
                     If LNE > CmtEnd Then Exit While
@@ -232,7 +232,7 @@ Partial Public Class QueryAnalytics
                     If CmtEnd = -1 Then Exit While
                 End While
                 If CmtEnd = -1 Then Exit While
-                Z = Cleantext.IndexOf(System.[Char].ConvertFromUtf32(10), Z)
+                Z = Cleantext.IndexOf(vbLf, Z)
                 If Z = -1 Then Exit While
             End While
             'remove -- remarks from the cleantext variable
@@ -240,19 +240,19 @@ Partial Public Class QueryAnalytics
             While Z < Cleantext.Length
                 Z2 = Cleantext.IndexOf("--", Z)
                 If Z2 = -1 Then Exit While Else Z = Z2 + 2
-                LNE = Cleantext.IndexOf(System.[Char].ConvertFromUtf32(10), Z2)
+                LNE = Cleantext.IndexOf(vbLf, Z2)
                 If LNE = -1 Then LNE = Cleantext.Length
                 ' This keeps "--" and the line feed and drops only the text between them. For
                 ' example, "ab--xy" followed by a line feed becomes "ab--" followed by the line
                 ' feed. A last line without a line feed is cleared to the end of the text.
                 Cleantext = Cleantext.Remove(Z2 + 2, LNE - 2 - Z2)
-                Z = Cleantext.IndexOf(System.[Char].ConvertFromUtf32(10), Z)
+                Z = Cleantext.IndexOf(vbLf, Z)
                 If (Z = -1) Then Exit While
             End While
             'add "^" and the line number to the end of each line
             Z = 0
             While Z < Cleantext.Length
-                Z2 = Cleantext.IndexOf(System.[Char].ConvertFromUtf32(10), Z)
+                Z2 = Cleantext.IndexOf(vbLf, Z)
                 If Z2 = -1 Then Exit While
                 ' The marker goes in before each line feed, so numbering starts at 0. For example,
                 ' "a", line feed, "b" becomes "a^0", line feed, "b^1".
@@ -260,7 +260,7 @@ Partial Public Class QueryAnalytics
                 Z4 = Z4 + 1
                 ' Z still points before the inserted marker, so this finds the same line feed, now
                 ' shifted right, and moves past it.
-                Z = Cleantext.IndexOf(System.[Char].ConvertFromUtf32(10), Z) + 1
+                Z = Cleantext.IndexOf(vbLf, Z) + 1
 
             End While
             ' The last line has no line feed, so its marker is appended here.
@@ -281,7 +281,7 @@ Partial Public Class QueryAnalytics
             ' keywords are matched on upper-cased text.
             For Z3 = 0 To Z2 - 17
                 ' Line feeds are counted from 0, matching the "^n" numbering from CleanCode.
-                If ccode.Substring(Z3, 1) = Char.ConvertFromUtf32(10) Then
+                If ccode.Substring(Z3, 1) = vbLf Then
                     curline = curline + 1
                 Else
 
@@ -354,7 +354,7 @@ Partial Public Class QueryAnalytics
         Try
             ' The upper bound keeps Substring in range for every probe.
             For Z3 = 0 To Z2 - 17
-                If ccode.Substring(Z3, 1) = Char.ConvertFromUtf32(10) Then
+                If ccode.Substring(Z3, 1) = vbLf Then
                     curline = curline + 1
                 Else
 

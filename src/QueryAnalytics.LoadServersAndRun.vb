@@ -178,7 +178,7 @@ Partial Public Class QueryAnalytics
         ' The loop runs one past the last stored line. That slot is Nothing, and Nothing equals ""
         ' in VB, so it is skipped. Blank lines in the file are dropped the same way.
         For copycount = 0 To loopcount
-            If Not SaveArray(copycount, 0) = Chr(13) + Chr(10) And Not SaveArray(copycount, 0) = "" Then
+            If Not SaveArray(copycount, 0) = vbCrLf And Not SaveArray(copycount, 0) = "" Then
                 wtr.WriteLine(SaveArray(copycount, 0))
             End If
         Next
@@ -213,7 +213,7 @@ Partial Public Class QueryAnalytics
         Do While Not (line Is Nothing)
 
             If blnStartServers = True Then
-                If (line.Length > 0) And Not (line = Chr(13) + Chr(10)) Then
+                If (line.Length > 0) And Not (line = vbCrLf) Then
                     CboServer.Items.Add(line)
                 End If
             End If

@@ -65,7 +65,7 @@ Partial Public Class QueryAnalytics
     Private Function CommentDynamicCode(ByVal textin As String) As String
         Dim ExcludeWhiteSpace, isrwhere As Boolean
         Dim CodeType As String
-        Dim asciicode, start, EQLoc, AmpLoc, StmtStart, LnCnt2, LineStart, LineEnd, AptCode, Apt2Code As Integer
+        Dim asciicode, start, EQLoc, AtLoc, StmtStart, LnCnt2, LineStart, LineEnd, AptCode, LfLoc As Integer
         Dim CurrentLetter As String
         Dim Z, Z2, Z3, Z4, Z5, Z6 As Integer
         Try
@@ -92,14 +92,14 @@ Partial Public Class QueryAnalytics
                 LineEnd = 0
                 ' The window is 80 characters, or fewer when it would pass the end of the text.
                 If start + 80 > Z2 Then Z3 = Z2 - (start + 1) Else Z3 = 80
-                AmpLoc = textin.IndexOf("@", start, Z3)
+                AtLoc = textin.IndexOf("@", start, Z3)
                 EQLoc = textin.IndexOf("=", start, Z3)
                 AptCode = textin.IndexOf("'", start, Z3)
-                Apt2Code = textin.IndexOf(vbLf, start, Z3)
+                LfLoc = textin.IndexOf(vbLf, start, Z3)
                 ' This only acts when '@', then '=', then a quote, then a line feed appear in that
                 ' order within the window. That is an assignment of a string literal to a
                 ' variable, such as @sql = 'select ...'.
-                If AmpLoc <> -1 And AmpLoc < EQLoc And EQLoc <> -1 And EQLoc < AptCode And AptCode <> -1 And AptCode < Apt2Code And Apt2Code <> -1 Then
+                If AtLoc <> -1 And AtLoc < EQLoc And EQLoc <> -1 And EQLoc < AptCode And AptCode <> -1 And AptCode < LfLoc And LfLoc <> -1 Then
                     'EQLOC is the @varedit = 'select ... part of the script 
                     Z = AptCode + 1
                     For Z6 = AptCode + 1 To Z2 - 7

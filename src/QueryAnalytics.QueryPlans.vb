@@ -258,15 +258,14 @@ Partial Public Class QueryAnalytics
             ' SET SHOWPLAN_ALL must be the only statement in its batch, so it is sent alone before
             ' the query. While it is on, statements are not run and each one returns its plan rows
             ' instead.
-            Dim tmpDisplayQualities As String = "set showplan_all on; "
-            Dim cmdCreateView As New SqlCommand
-            With cmdCreateView
+            Dim cmdShowPlan As New SqlCommand
+            With cmdShowPlan
                 .Connection = cn
-                .CommandText = tmpDisplayQualities
+                .CommandText = "set showplan_all on; "
             End With
             Dim sdr As SqlDataReader
             Try
-                cmdCreateView.ExecuteNonQuery()
+                cmdShowPlan.ExecuteNonQuery()
             Catch ex As Exception
                 sdr = Nothing
                 Exit Sub
@@ -274,10 +273,10 @@ Partial Public Class QueryAnalytics
 
             ' A "]" in the database name is doubled to stay inside the bracketed identifier, so
             ' "a]b" becomes "[a]]b]".
-            cmdCreateView.CommandText = "use [" + CboDatabase.Text.Replace("]", "]]") + "]; " & vbLf & SendText
+            cmdShowPlan.CommandText = "use [" + CboDatabase.Text.Replace("]", "]]") + "]; " & vbLf & SendText
 
             Try
-                sdr = cmdCreateView.ExecuteReader()
+                sdr = cmdShowPlan.ExecuteReader()
 
                 ' Each statement's plan comes back as its own result set.
                 Do While sdr.HasRows
@@ -338,7 +337,7 @@ Partial Public Class QueryAnalytics
                 If sdr IsNot Nothing Then sdr.Close()
                 sdr = Nothing
             End Try
-            cmdCreateView.Dispose()
+            cmdShowPlan.Dispose()
         Catch
         End Try
     End Sub

@@ -693,10 +693,10 @@ Endrelation:    Left_Variable_String = ""
                 Dim Select_Index As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT ", index1)
                 Dim Select_Return_Index As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT" & Chr(10), index1)
                 Dim SELECT_TAB_INDEX As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT" & Chr(9), index1)
-                Dim SELECT_COLON_INDEX As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT" & Chr(94), index1)
+                Dim SELECT_CARET_INDEX As Integer = MarkedTextBox.ToUpper.IndexOf("SELECT" & Chr(94), index1)
                 If Select_Return_Index <> -1 And (Select_Return_Index < Select_Index Or Select_Index = -1) Then Select_Index = Select_Return_Index
                 If SELECT_TAB_INDEX <> -1 And (SELECT_TAB_INDEX < Select_Index Or Select_Index = -1) Then Select_Index = SELECT_TAB_INDEX
-                If SELECT_COLON_INDEX <> -1 And (SELECT_COLON_INDEX < Select_Index Or Select_Index = -1) Then Select_Index = SELECT_COLON_INDEX
+                If SELECT_CARET_INDEX <> -1 And (SELECT_CARET_INDEX < Select_Index Or Select_Index = -1) Then Select_Index = SELECT_CARET_INDEX
                 If Select_Index = -1 Then
                     Exit Sub
                 Else

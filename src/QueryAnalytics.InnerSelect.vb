@@ -4,10 +4,6 @@ Imports System.Text.RegularExpressions
 Partial Public Class QueryAnalytics
     Inherits System.Windows.Forms.Form
 
-#Region " Global Declaractions "
-
-#End Region
-
     ''' <summary>
     ''' Hands the FROM list to InAInnerFrom, then collects relations from compare operators. Any
     ''' exception ends the sub silently; rows already added stay.

@@ -4,9 +4,6 @@ Imports System.Environment
 Partial Public Class QueryAnalytics
     Inherits System.Windows.Forms.Form
 
-#Region "Global Declarations"
-
-#End Region
     Function fSortArray(arToSort As Array, sortBy As Integer, compareDates As Boolean, IsNumericData As Boolean) As Array
         Try
             Dim i As Integer, j As Integer, r As Integer

@@ -14,14 +14,6 @@ Imports System.Data.SqlTypes
 Partial Public Class QueryAnalytics
     Inherits System.Windows.Forms.Form
 
-#Region " Windows Form Designer generated code "
-
-#End Region
-
-#Region "Globals"
-
-#End Region
-
 #Region "Check SQL Code"
     ''' <summary>
     ''' Replaces control keywords with the marker "RSV" so FindDeclares and FindSelects can treat

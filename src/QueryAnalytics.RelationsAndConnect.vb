@@ -3,8 +3,6 @@ Imports System.Data.SqlClient
 Partial Public Class QueryAnalytics
     Inherits System.Windows.Forms.Form
 
-    ' global variables
-
     Private Sub CompareRelations()
         Try
             Dim Left_Valid As Boolean, Right_Valid As Boolean

@@ -5,10 +5,6 @@ Imports System.Management
 Partial Public Class QueryAnalytics
     Inherits System.Windows.Forms.Form
 
-#Region "Public Declarations"
-
-#End Region
-
 #Region "Public Subroutines"
 
     ''' <summary>
@@ -18,7 +14,7 @@ Partial Public Class QueryAnalytics
     Private Function SetSelectReservedWords(ByVal textin As String) As String
 
         Try
-            '1. Replace WHERE, INNER, LEFT, AND, CASE and OR in method call with RSV to avoid the reserved word line-breaking issue
+            'Replace WHERE, INNER, LEFT, AND, CASE and OR in method call with RSV to avoid the reserved word line-breaking issue
             textin = Regex.Replace(textin, " WHERE ", " RSV ", RegexOptions.IgnoreCase)
             textin = Regex.Replace(textin, " WHERE", " RSV ", RegexOptions.IgnoreCase)
             textin = Regex.Replace(textin, " INNER ", " RSV ", RegexOptions.IgnoreCase)
